@@ -216,6 +216,12 @@ Public Class DWin_ExportSel 'the form - dockable window
 
     End Sub
 
+    Private Sub txtOUT_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtOUT.TextChanged
+        ' The output name is checked again on every keystroke.
+        ValidateString(txtOUT.Text, "Output name", "Source Layer")
+
+    End Sub
+
     Private Sub btnDRAW_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDRAW.Click
         'to select with polygon
 
