@@ -10,7 +10,7 @@ Public Class MainForm
     Inherits Form
     Private ReadOnly m_app As HostApplication
     Public ReadOnly LayerList As New ListBox With {.Dock = DockStyle.Left, .Width = 170, .IntegralHeight = False}
-    Public ReadOnly DockPanel As New Panel With {.Dock = DockStyle.Right, .Width = 220, .Visible = False}
+    Public ReadOnly DockPanel As New Panel With {.Dock = DockStyle.Right, .Width = 260, .Visible = False}
     Public ReadOnly MapView As MapView
     ''' <summary>The toolbar buttons; each one's Tag is its CommandItem and its Name the command's ProgId.</summary>
     Public ReadOnly Buttons As New List(Of ToolStripButton)
@@ -75,7 +75,9 @@ Public Class MapView
         DoubleBuffered = True
         BackColor = Color.White
         SetStyle(ControlStyles.StandardClick Or ControlStyles.StandardDoubleClick, True)
+        ' A redraw of the map wipes a feedback's rubber band, as in ArcMap; the feedback draws it again when it moves.
         AddHandler app.Map.Changed, Sub()
+                                        Display.Sketch = Nothing
                                         FitExtent()
                                         Invalidate()
                                     End Sub
