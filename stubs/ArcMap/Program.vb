@@ -8,7 +8,13 @@ Public Module Program
             Return 1
         End If
         Application.EnableVisualStyles()
-        Dim host As New HostApplication(args(0))
+        Dim host As HostApplication
+        Try
+            host = New HostApplication(args(0))
+        Catch ex As IO.IOException
+            Console.Error.WriteLine(ex.Message)
+            Return 1
+        End Try
         Application.Run(host.MainForm)
         Return 0
     End Function
