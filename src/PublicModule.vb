@@ -1889,12 +1889,13 @@ Module PublicModule
         'Median, 1st quartile, and 3rd quartile
         If Math.IEEERemainder(i, 2) = 0 Then
             ' After the loop, i equals iCount + 1, the number of values, so the test picks the
-            ' even-count branch. Indices go through Math.Round, which rounds halves to the even
-            ' integer (1.5 → 2, 2.5 → 2). Odd-count example: sorted 1, 3, 5, 7, 9 (iCount 4) give
-            ' median index 2 → 5, quartile indices 1 and 3 → 3 and 7, and IQR 4.
-            dMedian = (dFeatureValueArr(CInt(Math.Round(iCount * 0.5))) + dFeatureValueArr(CInt(Math.Round(iCount * 0.5 + 1)))) / 2
-            dLowerQuartile = (dFeatureValueArr(CInt(Math.Round(iCount * 0.25))) + dFeatureValueArr(CInt(Math.Round(iCount * 0.25 + 1)))) / 2
-            dUpperQuartile = (dFeatureValueArr(CInt(Math.Round(iCount * 0.75))) + dFeatureValueArr(CInt(Math.Round(iCount * 0.75 + 1)))) / 2
+            ' even-count branch. Each value is the mean of the two values around the position,
+            ' so indices are rounded down: sorted 1, 2, 3, 4 (iCount 3) give median (2 + 3) / 2.
+            ' Odd-count example: sorted 1, 3, 5, 7, 9 (iCount 4) give median index 2 → 5,
+            ' quartile indices 1 and 3 → 3 and 7, and IQR 4.
+            dMedian = (dFeatureValueArr(CInt(Math.Floor(iCount * 0.5))) + dFeatureValueArr(CInt(Math.Floor(iCount * 0.5 + 1)))) / 2
+            dLowerQuartile = (dFeatureValueArr(CInt(Math.Floor(iCount * 0.25))) + dFeatureValueArr(CInt(Math.Floor(iCount * 0.25 + 1)))) / 2
+            dUpperQuartile = (dFeatureValueArr(CInt(Math.Floor(iCount * 0.75))) + dFeatureValueArr(CInt(Math.Floor(iCount * 0.75 + 1)))) / 2
         Else
             dMedian = dFeatureValueArr(CInt(Math.Round(iCount * 0.5)))
             dLowerQuartile = dFeatureValueArr(CInt(Math.Round(iCount * 0.25)))
