@@ -279,6 +279,7 @@ Namespace ESRI.ArcGIS.Editor
     Public Class Editor
         Implements IEditor, IEditLayers, IExtension
         Private m_state As esriEditState = esriEditState.esriStateNotEditing
+        Private m_workspace As Workspace
         Public ReadOnly Property Name As String Implements IExtension.Name
             Get
                 Return "ESRI Object Editor"
@@ -292,9 +293,13 @@ Namespace ESRI.ArcGIS.Editor
         Public Sub StartEditing(ByVal workspace As IWorkspace) Implements IEditor.StartEditing
             If m_state = esriEditState.esriStateEditing Then Throw New InvalidOperationException("An edit session is already open.")
             m_state = esriEditState.esriStateEditing
+            m_workspace = CType(workspace, Workspace)
+            m_workspace.Editing = True
         End Sub
         Public Sub StopEditing(ByVal saveChanges As Boolean) Implements IEditor.StopEditing
             m_state = esriEditState.esriStateNotEditing
+            m_workspace?.StopEditing()
+            m_workspace = Nothing
         End Sub
         Public Sub StartOperation() Implements IEditor.StartOperation
         End Sub

@@ -324,7 +324,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Shape = copy
             End If
             If Row.RowState = DataRowState.Detached Then m_class.Table.Rows.Add(Row)
-            m_class.Save()
+            m_class.Changed()
         End Sub
     End Class
 
@@ -531,6 +531,11 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
+        ''' <summary>Writes the class back now, or when the edit session open on its workspace stops.</summary>
+        Friend Sub Changed()
+            If m_workspace.Editing Then m_workspace.Edited.Add(Me) Else Save()
+        End Sub
+
         ''' <summary>Writes the class back to its file.</summary>
         Public Sub Save()
             Dim inv = CultureInfo.InvariantCulture
@@ -614,6 +619,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         Friend ReadOnly Folder As String
         Private ReadOnly m_path As String
         Private ReadOnly m_classes As New Dictionary(Of String, FeatureClass)(StringComparer.OrdinalIgnoreCase)
+        ''' <summary>Set while an edit session is open; the classes changed in it are written when it stops.</summary>
+        Public Property Editing As Boolean
+        Friend ReadOnly Edited As New HashSet(Of FeatureClass)
 
         ''' <summary>Turns a path written with backslashes into one for this system.</summary>
         Public Shared Function LocalPath(ByVal p As String) As String
@@ -654,6 +662,13 @@ Namespace ESRI.ArcGIS.Geodatabase
             If Not m_classes.ContainsKey(name) Then Throw New IOException("Feature class not found: " & name)
             Return m_classes(name)
         End Function
+        Public Sub StopEditing()
+            Editing = False
+            For Each fc In Edited
+                fc.Save()
+            Next
+            Edited.Clear()
+        End Sub
         Public Function Contains(ByVal name As String) As Boolean
             Return m_classes.ContainsKey(name)
         End Function
