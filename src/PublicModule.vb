@@ -2782,8 +2782,8 @@ Module PublicModule
                     pPolyline = New Polyline
                     pPointCollPrev = pPolyline
                     ' dLongtitudeNew is 0 on a line that starts at the crater centre. On a
-                    ' continuation after a crossing or a restart it holds the previous segment's
-                    ' length. In that case vertex 0 has a non-zero distance in dTimeEJ(0) and is
+                    ' continuation after a crossing or a restart it holds the length of the earlier
+                    ' segments. In that case vertex 0 has a non-zero distance in dTimeEJ(0) and is
                     ' shifted too.
                     If dLongtitudeNew = 0 Then
                         pPointCollPrev.AddPoint(pLmiCenterPntColl.Point(0))
@@ -2830,7 +2830,7 @@ Module PublicModule
                     pEndPoint.PutCoords(pPointColl.Point(pPointColl.PointCount - 1).X, pPointColl.Point(pPointColl.PointCount - 1).Y)
                 End If
 
-                ' This exit compares CurrentDist plus the previous segment's length with the
+                ' This exit compares CurrentDist plus the earlier segments' length with the
                 ' limit. It measures distance from the crater, not from the segment start, and is
                 ' only reached when no crossing was flagged on the previous pass.
                 CreateStorePLine(pPolyline2, pFromPoint, pEndPoint, pGCS, pTraFClass, EllipseID, _
@@ -2842,14 +2842,14 @@ Module PublicModule
 
             ' After 8,000 km (8,000 passes) on one segment, the segment restarts at the last
             ' computed point with the final geodesic bearing there, and the step counter resets.
-            ' dLongtitudeNew then holds the length of the segment just closed.
+            ' The length of the segment just closed is added to dLongtitudeNew.
             If CurrentDist >= 8000000 Then
                 'recalculates the geodetic bearing every 8000 km
                 Brng = GetFinalGeodeticBearing(OldLatitude, OldLongtitude, NewLatLon.Lat2B, NewLatLon.Lon2B, _
                     pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
                 OldLatitude = NewLatLon.Lat2B
                 OldLongtitude = NewLatLon.Lon2B
-                dLongtitudeNew = CurrentDist
+                dLongtitudeNew = dLongtitudeNew + CurrentDist
                 iStep = 1
                 CurrentDist = dMaxDistance * iStep
                 iLon180Iter = 0
@@ -2898,7 +2898,7 @@ Module PublicModule
 
                 'reset iteration step and setup variables to continue the line after it has passed through the 180 Long
                 iStep = 1
-                dLongtitudeNew = CurrentDist
+                dLongtitudeNew = dLongtitudeNew + CurrentDist
                 CurrentDist = dMaxDistance * iStep
                 ' The continuation bearing is the final bearing, at the crossing point, of the
                 ' geodesic from the segment start.
@@ -2920,9 +2920,9 @@ Module PublicModule
 
                 'adds the first value to a new pline
                 If bCEEJV = True Then
-                    ' dTimeEJ restarts with the new line. Entry 0 takes dLongtitudeNew, the length
-                    ' of the segment just closed, so drift on the new piece does not restart from
-                    ' zero.
+                    ' dTimeEJ restarts with the new line. Entry 0 takes dLongtitudeNew, the distance
+                    ' from the crater to the crossing, so drift on the new piece does not restart
+                    ' from zero.
                     ReDim dTimeEJ(1)
                     dTimeEJ(0) = dLongtitudeNew
                     x = 1
@@ -2958,7 +2958,7 @@ Module PublicModule
                 CreateStorePLine(pPolyline2, pFromPoint, pEndPoint, pGCS, pTraFClass, EllipseID, _
                                  dLon1, dLat1)
                 iStep = 1
-                dLongtitudeNew = CurrentDist
+                dLongtitudeNew = dLongtitudeNew + CurrentDist
                 CurrentDist = dMaxDistance * iStep
                 Brng = GetFinalGeodeticBearing(OldLatitude, OldLongtitude, NewLatLon.Lat2B, NewLatLon.Lon2B, _
                                                     pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
