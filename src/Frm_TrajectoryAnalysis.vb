@@ -1041,7 +1041,7 @@ Public Class Frm_TrajectoryAnalysis
         '************************************************************************************
         'PURPOSE:
         'Main processing subroutine generating the trajectories from the selected ellipses.
-        'REQUIRES: 'ProgressDialogDispose', 'GetFeatCountSumm', 'GetFeatureCount',
+        'REQUIRES: 'ProgressDialogDispose', 'GetFeatCountSumm', 'GetSelectionCount',
         '   'SelectByAttributes', 'CreateFCGP', 'AddField', 'RunGeodesics', 'DissolveGP',
         '   'Calculator', 'SumProgramHeader', 'SumEndProgram', 'SaveSummaryReport'
         '   and 'RemoveFLayer' functions/subs.
@@ -1126,7 +1126,7 @@ Public Class Frm_TrajectoryAnalysis
 
             ' When nothing matches, no feature class is created. The summary is still saved under
             ' the final output name.
-            If GetFeatureCount(TAF.sFLAYER) <= 0 Then
+            If GetSelectionCount(TAF.sFLAYER) <= 0 Then
                 'If no ellipse meet the parameters
 
                 MsgBox("There are no ellipses with major-axis " & TAF.sEMAMOD & " " & TAF.sEMAVAL & _
