@@ -773,7 +773,7 @@ Public Class Frm_IntersectionAnalysis
 
             ' When no clusters match, the run ends before any centroid is made, and the report is
             ' saved as interrupted rather than canceled.
-            If GetFeatureCount(sIntName & "_" & sBuffName & "_JOIN") <= 0 Then
+            If GetSelectionCount(sIntName & "_" & sBuffName & "_JOIN") <= 0 Then
                 MsgBox("There are no intersection clusters with " & IAF.sCMOD & IAF.sCPNUM & " intersections.", MsgBoxStyle.Information, "Centroid Analysis Interrupted")
                 sSummary += SumEndProgram("INTERRUPTED: No clusters to compute centroid.", sDate, sTime)
                 ProgressDialogDispose(pProDlg, pStepPro, pTrkCan, pProDlgFact)
