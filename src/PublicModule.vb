@@ -1892,9 +1892,9 @@ Module PublicModule
             ' even-count branch. Indices go through Math.Round, which rounds halves to the even
             ' integer (1.5 → 2, 2.5 → 2). Odd-count example: sorted 1, 3, 5, 7, 9 (iCount 4) give
             ' median index 2 → 5, quartile indices 1 and 3 → 3 and 7, and IQR 4.
-            dMedian = (dFeatureValueArr(CInt(Math.Round(iCount * 0.5))) + dFeatureValueArr(CInt(Math.Round(iCount * 0.5 + 1)))) / 2
-            dLowerQuartile = (dFeatureValueArr(CInt(Math.Round(iCount * 0.25))) + dFeatureValueArr(CInt(Math.Round(iCount * 0.25 + 1)))) / 2
-            dUpperQuartile = (dFeatureValueArr(CInt(Math.Round(iCount * 0.75))) + dFeatureValueArr(CInt(Math.Round(iCount * 0.75 + 1)))) / 2
+            dMedian = (dFeatureValueArr(CInt(Math.Round(iCount * 0.5))) + dFeatureValueArr(Math.Min(CInt(Math.Round(iCount * 0.5 + 1)), iCount))) / 2
+            dLowerQuartile = (dFeatureValueArr(CInt(Math.Round(iCount * 0.25))) + dFeatureValueArr(Math.Min(CInt(Math.Round(iCount * 0.25 + 1)), iCount))) / 2
+            dUpperQuartile = (dFeatureValueArr(CInt(Math.Round(iCount * 0.75))) + dFeatureValueArr(Math.Min(CInt(Math.Round(iCount * 0.75 + 1)), iCount))) / 2
         Else
             dMedian = dFeatureValueArr(CInt(Math.Round(iCount * 0.5)))
             dLowerQuartile = dFeatureValueArr(CInt(Math.Round(iCount * 0.25)))
