@@ -120,7 +120,7 @@ Public Class IntersectionTests
     <InlineData(2)>
     <InlineData(7)>
     Public Sub TheSummaryGivesTheMedianAndAtMostFiveTopCentroidsByCountThenArea(ByVal rows As Integer)
-        Dim counts = {4, 9, 9, 2, 7, 9, 4}, areas = {2.0, 5.0, 1.5, 1.0, 3.0, 3.0, 0.5}
+        Dim counts = {9, 9, 4, 2, 7, 9, 4}, areas = {5.0, 1.5, 2.0, 1.0, 3.0, 3.0, 0.5}
         Dim ridges = Cls("Ridges")
         Dim fc = CType(ridges.Workspace, Workspace).CreateFeatureClass("C" & rows, esriGeometryType.esriGeometryPoint, ridges.SpatialReference,
             {New Field("B_JOID", esriFieldType.esriFieldTypeInteger), New Field("B_PNT_COUNT", esriFieldType.esriFieldTypeInteger),
@@ -135,8 +135,8 @@ Public Class IntersectionTests
         Dim expected = Enumerable.Range(0, rows).OrderByDescending(Function(i) counts(i)).ThenBy(Function(i) areas(i)).Take(5)
         Assert.Contains("|OBJECTID|B_JOID|B_PNT_COUNT|B_AREA_KM2|B_PNT_DENS|", table)
         Assert.Equal(expected.Select(Function(i) {CStr(i + 1), CStr(11 + i), CStr(counts(i)), areas(i).ToString("F1"), (counts(i) / areas(i)).ToString("F4")}), TableRows(table))
-        Dim sorted = counts.Take(rows).OrderBy(Function(n) n).ToArray()
-        Assert.Contains(String.Format("| 50% Median         ={0,16:F4}|", (sorted((rows - 1) \ 2) + sorted(rows \ 2)) / 2), CalcStats("Counts", fc.Name, "B_PNT_COUNT"))
+        Dim sorted = areas.Take(rows).OrderBy(Function(a) a).ToArray()
+        Assert.Contains(String.Format("| 50% Median         ={0,16:F4}|", (sorted((rows - 1) \ 2) + sorted(rows \ 2)) / 2), CalcStats("Areas", fc.Name, "B_AREA_KM2"))
     End Sub
 
     <Fact>
