@@ -1010,7 +1010,7 @@ Public Class Frm_ClusterAnalysis
                         SelectByAttributes(CAF.sFLAYER & "_" & sDISSOLVE & "_JOIN", "PNT_COUNT", CAF.sDDMOD & CAF.sDDPNUM, False)
 
                         'Checks number of selected shapes to generate cluster/ellipse
-                        If GetFeatureCount(CAF.sFLAYER & "_" & sDISSOLVE & "_JOIN") <= 0 Then
+                        If GetSelectionCount(CAF.sFLAYER & "_" & sDISSOLVE & "_JOIN") <= 0 Then
                             MsgBox("There are no crater clusters with " & CAF.sDDMOD & CAF.sDDPNUM & " craters.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Cluster Analysis Interrupted")
                             pSumFile = pSumFile & SumEndProgram("INTERRUPTED: No clusters to compute directional distributions.", sDATE, sSTIME)
                             ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)

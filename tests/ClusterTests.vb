@@ -99,6 +99,13 @@ Public Class ClusterTests
     End Sub
 
     <Fact>
+    Public Sub AThresholdNoClusterReachesStopsTheRunWithItsMessage()
+        Dim answerer = Run(Sub(f) f.txtDDPNUM.Text = "30")
+        Assert.Contains("There are no crater clusters with >=30 craters.", answerer.Texts)
+        Assert.DoesNotContain(m_host.Map.LayerList, Function(l) l.Name.StartsWith("E_"))
+    End Sub
+
+    <Fact>
     Public Sub TheFormRefusesBadNumbersAndExistingOutputNames()
         Dim answerer As New ModalAnswerer()
         Using answerer
