@@ -2930,10 +2930,10 @@ Module PublicModule
                 End If
 
                 'calculate new Lat & Long 2B from the new start point
-                NewLatLon = GetNewLatLon(NewLatLon.Lat2B, OldLongtitude180, dRotEJ, CurrentDist, pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
+                NewLatLon = GetNewLatLon(NewLatLon.Lat2B, OldLongtitude180, Brng, CurrentDist, pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
 
-                ' The point just computed from the crossing used the ellipse rotation dRotEJ. From
-                ' the next pass on, points use Brng and the new segment start.
+                ' The point just computed from the crossing and the points of the next passes use
+                ' Brng from the new segment start.
                 iLon180Iter = 0
             ElseIf iLon180Iter = -1 Then
                 'repeats as above but for iLon180Iter Negative values
@@ -2979,7 +2979,7 @@ Module PublicModule
                     dTimeEJ(0) = dLongtitudeNew
                     x = 1
                 End If
-                NewLatLon = GetNewLatLon(NewLatLon.Lat2B, OldLongtitude180, dRotEJ, CurrentDist, pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
+                NewLatLon = GetNewLatLon(NewLatLon.Lat2B, OldLongtitude180, Brng, CurrentDist, pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
                 iLon180Iter = 0
             End If
 
@@ -3167,10 +3167,11 @@ Module PublicModule
 
                 sinalpha = cosU1 * cosU2 * sinlamda / sinSigma
                 cos2alpha = 1 - sinalpha * sinalpha
-                ' When both points lie on the equator, cos2alpha is 0 and this division is 0 / 0.
+                ' When both points lie on the equator, cos2alpha is 0 and this division is 0 / 0,
+                ' which gives NaN; the term is then 0.
                 cos2sigmam = cosSigma - 2 * sinU1 * sinU2 / cos2alpha
 
-                If Not IsNumeric(cos2sigmam) Then cos2sigmam = 0
+                If Double.IsNaN(cos2sigmam) Then cos2sigmam = 0
 
                 C = f / 16 * cos2alpha * (4 + f * (4 - 3 * cos2alpha))
                 Lamda1 = Lamda
@@ -3301,7 +3302,7 @@ Module PublicModule
                 cos2alpha = 1 - sinalpha * sinalpha
                 cos2sigmam = cosSigma - 2 * sinU1 * sinU2 / cos2alpha
 
-                If Not IsNumeric(cos2sigmam) Then cos2sigmam = 0
+                If Double.IsNaN(cos2sigmam) Then cos2sigmam = 0
 
                 C = f / 16 * cos2alpha * (4 + f * (4 - 3 * cos2alpha))
                 lamda1 = lamda

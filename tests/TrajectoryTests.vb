@@ -170,6 +170,8 @@ Public Class TrajectoryTests
             Assert.InRange(pieces(0).Last().X * sign, 179.9, 180)
             Assert.InRange(pieces(1)(0).X * sign, -180, -179.9)
             Assert.Equal(pieces(0).Last().Y, pieces(1)(0).Y, 1)
+            ' The piece beyond goes on with the bearing the line had at the crossing from its first step.
+            Assert.Equal(Bearing(pieces(1)(1), pieces(1)(2)), Bearing(pieces(1)(0), pieces(1)(1)), 1)
             Assert.InRange(Length(pieces(0)) + Length(pieces(1)), Math.PI * R / 2 - 2500, Math.PI * R / 2)
             Dim full = Line(170 * sign, 10 * sign, 170 - 90 * sign, "360", Nothing).Single()
             Assert.InRange(full.Last().X * sign, 180, 180.05)
