@@ -136,9 +136,8 @@ Public Class DWin_ExportSel 'the form - dockable window
             pLayer = pEnumLayers.Next
             While pLayer Is Nothing = False
                 pFeaLayer = pLayer
-                ' An exception from any layer jumps to the Catch, so layers after it are not added
-                ' to the list.
-                If pFeaLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then Me.cmbLAYER.Items.Add(pLayer.Name)
+                ' A layer with a broken data source has no feature class and is left out.
+                If Not pFeaLayer.FeatureClass Is Nothing AndAlso pFeaLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then Me.cmbLAYER.Items.Add(pLayer.Name)
                 pLayer = pEnumLayers.Next
             End While
 

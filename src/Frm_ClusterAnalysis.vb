@@ -76,9 +76,10 @@ Public Class Frm_ClusterAnalysis
             pLayer = pe.Next
             Do Until pLayer Is Nothing
                 ' An exception anywhere in the walk ends the listing and shows the no-layers
-                ' message. Names already added stay in the list.
+                ' message. Names already added stay in the list. A layer with a broken data source
+                ' has no feature class and is left out.
                 Dim pFLayer As IFeatureLayer = pLayer
-                If pFLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then
+                If Not pFLayer.FeatureClass Is Nothing AndAlso pFLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then
                     cboLAYER.Items.Add(pLayer.Name)
                 End If
                 pLayer = pe.Next

@@ -71,7 +71,7 @@ Public Class Frm_IntersectionAnalysis
             pLayer = pEnumLayer.Next
             While Not pLayer Is Nothing
                 pFLayer = pLayer
-                If pFLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
+                If Not pFLayer.FeatureClass Is Nothing AndAlso pFLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
                     cboLAYER.Items.Add(pLayer.Name)
                 End If
                 pLayer = pEnumLayer.Next

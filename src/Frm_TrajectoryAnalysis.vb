@@ -92,10 +92,11 @@ Public Class Frm_TrajectoryAnalysis
                 Dim pFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
                 ' Every layer returned is treated as a feature layer. Any exception in this loop
                 ' ends the scan and shows the "No polygon feature layers" message. Items already
-                ' added stay in the list.
+                ' added stay in the list. A layer with a broken data source has no feature class
+                ' and is left out.
                 pFLayer = pLayer
 
-                If pFLayer.FeatureClass.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon Then
+                If Not pFLayer.FeatureClass Is Nothing AndAlso pFLayer.FeatureClass.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon Then
                     cboLAYER.Items.Add(pLayer.Name)
                 End If
                 pLayer = pEnumLayer.Next
