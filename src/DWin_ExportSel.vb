@@ -212,6 +212,8 @@ Public Class DWin_ExportSel 'the form - dockable window
             End If
             pLayer = pEnumLayers.Next
         End While
+        ' An earlier pick may have made the target unselectable.
+        pFeaLayer.Selectable = True
 
     End Sub
 

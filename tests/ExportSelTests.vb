@@ -62,6 +62,14 @@ Public Class ExportSelTests
 
         m_window.btnDRAW.PerformClick()
         Assert.IsType(Of ArcMap.SelectTool)(m_host.Tool)
+
+        ' Each pick leaves only the picked layer selectable, also one an earlier pick turned off.
+        For Each name In {"Craters_E1", "Craters"}
+            TestHost.DropDown(m_window.cmbLAYER)
+            m_window.cmbLAYER.SelectedItem = name
+        Next
+        Assert.True(m_craters.Selectable)
+        Assert.False(exported.Selectable)
     End Sub
 
     <Fact>
