@@ -24,11 +24,11 @@ Public Class Frm_ClusterAnalysis
 
         'Check for edit session
         Dim pEditor As IEditor = m_pApp.FindExtensionByName("ESRI Object Editor")
-        ' The rest of Load still runs after this. PerformClick goes through the Close button,
-        ' whose DialogResult is Cancel, so the form is dismissed as if the user had pressed Close.
+        ' The rest of Load still runs after this. DialogResult Cancel, the Close button's own, ends
+        ' the dialog as if the user had pressed Close (a click cannot, as the form is not shown yet).
         If pEditor.EditState = esriEditState.esriStateEditing Then
             MsgBox("You must be out of an edit session to continue.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Edit Session in Progress")
-            btnCANCEL.PerformClick()
+            Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End If
 
         'Intial parameters

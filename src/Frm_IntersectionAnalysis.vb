@@ -25,11 +25,11 @@ Public Class Frm_IntersectionAnalysis
         Dim fEditSession As Boolean
 
         pEditor = m_pApp.FindExtensionByName("ESRI Object Editor")
-        ' The rest of this Load handler still runs after the Cancel click.
+        ' The rest of this Load handler still runs after DialogResult Cancel ends the dialog.
         fEditSession = pEditor.EditState = esriEditState.esriStateEditing
         If fEditSession = True Then
             MsgBox("You must be out of an edit session to continue.", MsgBoxStyle.Exclamation, "Edit Session in Progress")
-            btnCANCEL.PerformClick()
+            Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End If
 
         ' The defaults are "<=" for the near distance and ">=" for points per cluster, chosen by

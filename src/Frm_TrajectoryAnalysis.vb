@@ -25,11 +25,11 @@ Public Class Frm_TrajectoryAnalysis
         Dim pEditor As ESRI.ArcGIS.Editor.IEditor
         pEditor = m_pApp.FindExtensionByName("ESRI Object Editor")
 
-        ' PerformClick on the Cancel button does not stop this handler. The combo defaults and
-        ' help text below are still applied.
+        ' DialogResult Cancel ends the dialog but does not stop this handler. The combo defaults
+        ' and help text below are still applied.
         If pEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
             MsgBox("You must be out of an edit session to continue.", MsgBoxStyle.Exclamation, "Edit Session in Progress")
-            btnCANCEL.PerformClick()
+            Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End If
 
         '******************************

@@ -44,4 +44,30 @@ Public Class HostTests
         Assert.True(host.DockableWindows.Single().IsVisible())
         Assert.Equal("Spatial Select & Export", host.DockableWindows.Single().Def.Caption)
     End Sub
+
+    <Fact>
+    Public Sub DuringAnEditSessionEachAnalysisCommandShowsItsMessageAndNoForm()
+        Dim host = TestHost.Start()
+        Dim editor = CType(host.FindExtensionByName("ESRI Object Editor"), ESRI.ArcGIS.Editor.IEditor)
+        editor.StartEditing(CType(host.Map.LayerOf("Craters").FeatureClass, IDataset).Workspace)
+        ' A form still open half a second after its message is answered is recorded and closed.
+        Dim shown As New List(Of String), ticks = 0
+        Using closer As New Timer With {.Interval = 30}
+            AddHandler closer.Tick, Sub()
+                                        Dim open = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().Assembly Is GetType(Frm_ClusterAnalysis).Assembly).ToList()
+                                        ticks = If(open.Count = 0 OrElse Application.OpenForms.Cast(Of Form)().Any(Function(x) x.GetType().Name = "MessageBoxForm"), 0, ticks + 1)
+                                        If ticks < 15 Then Exit Sub
+                                        shown.Add(open(0).Name)
+                                        open(0).Close()
+                                    End Sub
+            closer.Start()
+            Using answerer As New ModalAnswerer
+                For Each id In {"CyviTo.Cmd_ClusterAnalysis", "CyviTo.Cmd_EjectTraject", "CyviTo.Cmd_IntersectTraject"}
+                    host.Press(id)
+                Next
+                Assert.Equal(Enumerable.Repeat("Edit Session in Progress", 3), answerer.Captions)
+            End Using
+        End Using
+        Assert.Empty(shown)
+    End Sub
 End Class
