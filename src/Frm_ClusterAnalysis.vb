@@ -338,6 +338,7 @@ Public Class Frm_ClusterAnalysis
         ' must return a layer.
         If Me.cboLAYER.SelectedIndex = -1 Or pFLayer Is Nothing Then
             MsgBox("Please select feature layer.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Missing Parameter")
+            Exit Sub
 
             'Selected cluster nn analysis (using near distance)
         ElseIf radMETHNN.Checked = True Then
@@ -664,28 +665,34 @@ Public Class Frm_ClusterAnalysis
 
         'Variables
         Dim pSumFile As String = ""
-        ' Any unhandled error leaves through the outer Catch, which puts the summary built so far
-        ' on the clipboard instead of saving the report.
+        Dim pCTimer As ITrackCancel
+        Dim pPFDFact As IProgressDialogFactory
+        Dim pPDialog As IProgressDialog2
+        Dim pStepPro As IStepProgressor
+        Dim sDATE As String
+        Dim sSTIME As String
+        ' Any unhandled error leaves through the outer Catch, which shows it, closes the progress
+        ' dialog and saves the report; the summary built so far also goes on the clipboard.
         Try
 
             'Initialize progress dialog
-            Dim pCTimer As ITrackCancel = New CancelTracker
-            Dim pPFDFact As IProgressDialogFactory = New ProgressDialogFactory
-            Dim pPDialog As IProgressDialog2 = pPFDFact.Create(pCTimer, m_pApp.hWnd)
+            pCTimer = New CancelTracker
+            pPFDFact = New ProgressDialogFactory
+            pPDialog = pPFDFact.Create(pCTimer, m_pApp.hWnd)
             pPDialog.CancelEnabled = True
             pPDialog.Title = "Cluster Analysis"
             pPDialog.Animation = esriProgressAnimationTypes.esriProgressSpiral
-            Dim pStepPro As IStepProgressor = pPDialog
+            pStepPro = pPDialog
             pStepPro.MinRange = 0
             pStepPro.MaxRange = 16
             pStepPro.StepValue = 1
             pStepPro.Message = "Progress:"
 
             'Log start time
-            Dim sDATE As String = Now.Month.ToString & "/" & Now.Day.ToString & "/" & Now.Year.ToString
+            sDATE = Now.Month.ToString & "/" & Now.Day.ToString & "/" & Now.Year.ToString
             ' The parts are not zero-padded, and the seconds carry the milliseconds as a fraction:
             ' 9:05:07.250 gives "9:5:7.25".
-            Dim sSTIME As String = Now.Hour.ToString & ":" & Now.Minute.ToString & ":" & (Now.Second + (Now.Millisecond / 1000)).ToString
+            sSTIME = Now.Hour.ToString & ":" & Now.Minute.ToString & ":" & (Now.Second + (Now.Millisecond / 1000)).ToString
             pSumFile = pSumFile & SumProgramHeader("MIROVIO_Cluster_Analysis_Program", sDATE, sSTIME)
 
             'Define other variables
@@ -703,7 +710,7 @@ Public Class Frm_ClusterAnalysis
                 nAF = 0
 
                 'Dissolve name is the same as BDOUT with _MP removed
-                sDISSOLVE = CAF.sBDOUT.Remove(InStr(CAF.sBDOUT, "_MP") - 1, 3)
+                sDISSOLVE = CAF.sBDOUT.Remove(InStrRev(CAF.sBDOUT, "_MP") - 1, 3)
 
                 'Cancel point 1: check
                 If pCTimer.Continue = False Then
@@ -1310,8 +1317,12 @@ Public Class Frm_ClusterAnalysis
 
             'Exit on error and store summary contents in clipboard
         Catch ex As Exception
+            pSumFile = pSumFile & SumEndProgram("ERROR: Cluster analysis error.", sDATE, sSTIME)
+            ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Cluster Analysis Error")
             Clipboard.Clear()
             Clipboard.SetText(pSumFile)
+            SaveSummaryReport(CAF.sDDOUT, pSumFile)
             Exit Sub
         End Try
 

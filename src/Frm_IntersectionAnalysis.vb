@@ -532,12 +532,12 @@ Public Class Frm_IntersectionAnalysis
 
             iAdjCount = 0
             sInLayer = ""
-            ' InStr is 1-based and String.Remove is 0-based, hence the -1. For "I_Tracks_MP",
-            ' InStr gives 9 and Remove(8, 3) leaves "I_Tracks". Only the first "_MP" in the name
-            ' is removed, and sBuffName below is derived the same way.
-            sIntName = IAF.sIOUT.Remove(InStr(IAF.sIOUT, "_MP") - 1, 3)
+            ' InStrRev is 1-based and String.Remove is 0-based, hence the -1. For "I_Tracks_MP",
+            ' InStrRev gives 9 and Remove(8, 3) leaves "I_Tracks". Only the last "_MP", the
+            ' suffix, is removed, and sBuffName below is derived the same way.
+            sIntName = IAF.sIOUT.Remove(InStrRev(IAF.sIOUT, "_MP") - 1, 3)
             sIntUCName = sIntName & "_UC"
-            sBuffName = IAF.sBDOUT.Remove(InStr(IAF.sBDOUT, "_MP") - 1, 3)
+            sBuffName = IAF.sBDOUT.Remove(InStrRev(IAF.sBDOUT, "_MP") - 1, 3)
 
             ' The date is built month first, without zero padding.
             sDate = Now.Month.ToString & "/" & Now.Day.ToString & "/" & Now.Year.ToString
@@ -918,10 +918,14 @@ Public Class Frm_IntersectionAnalysis
             ProgressDialogDispose(pProDlg, pStepPro, pTrkCan, pProDlgFact)
             SaveSummaryReport(IAF.sCOUT, sSummary)
         Catch ex As Exception
-            ' Outside the buffer stage, an unexpected failure leaves no saved report; the summary
-            ' built so far is put on the clipboard instead.
+            ' Outside the buffer stage, an unexpected failure is shown and ends the report as an
+            ' error; the summary built so far is also put on the clipboard.
+            sSummary += SumEndProgram("ERROR: Intersection analysis error.", sDate, sTime)
+            ProgressDialogDispose(pProDlg, pStepPro, pTrkCan, pProDlgFact)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Intersection Analysis Error")
             Clipboard.Clear()
             Clipboard.SetText(sSummary)
+            SaveSummaryReport(IAF.sCOUT, sSummary)
         End Try
     End Sub
 

@@ -187,8 +187,10 @@ Public Class Frm_TrajectoryAnalysis
                 MsgBox("The layer selected does not contain the necessary fields for the trajectories to be computed:" & vbNewLine & _
                 "[MAJ_AXIS], [INV_FLAT], [Rotation], [CenterX], and [CenterY]." & vbNewLine & vbNewLine & _
                 "Make sure the layer is a polygon Ellipse layer produced by the 'MIROVIO Cluster Analysis' tool.", MsgBoxStyle.Exclamation, "Missing Field(s)")
-                ' On this path m_sTAFLayer and the output name are not updated. The layer stays
-                ' shown in the list.
+                ' On this path the layer stays shown in the list, but the output name and
+                ' m_sTAFLayer are cleared, so OK is refused.
+                txtTAOUT.Text = ""
+                m_sTAFLayer = Nothing
                 Exit Sub
 
             End If
@@ -1052,6 +1054,13 @@ Public Class Frm_TrajectoryAnalysis
         'Initialize summary variable
 
         Dim sSUMMARY As String = ""
+        Dim pTrackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel
+        Dim pProgressDialogFact As ESRI.ArcGIS.Framework.IProgressDialogFactory
+        Dim pProgressDialog As ESRI.ArcGIS.Framework.IProgressDialog2
+        Dim pStepProgressor As ESRI.ArcGIS.esriSystem.IStepProgressor
+        Dim sTAOUT_UD As String    'Ellipse trajectories output w/out "_UD"
+        Dim sDateNum As String    'Date of processing
+        Dim sTimeStr As String    'Time of processing
 
         Try
 
@@ -1059,22 +1068,18 @@ Public Class Frm_TrajectoryAnalysis
             'Initialize progress dialog
 
             'Other variables
-            Dim pTrackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel
             ' The same tracker is passed to the progress dialog, so its Cancel button is what the
             ' Continue checks see.
             pTrackCancel = New ESRI.ArcGIS.Display.CancelTracker
 
             'Progress dialog factory
-            Dim pProgressDialogFact As ESRI.ArcGIS.Framework.IProgressDialogFactory
             pProgressDialogFact = New ESRI.ArcGIS.Framework.ProgressDialogFactory
-            Dim pProgressDialog As ESRI.ArcGIS.Framework.IProgressDialog2
             pProgressDialog = pProgressDialogFact.Create(pTrackCancel, m_pApp.hWnd)
             pProgressDialog.CancelEnabled = True
             pProgressDialog.Title = "Trajectory Analysis"
             pProgressDialog.Animation = ESRI.ArcGIS.Framework.esriProgressAnimationTypes.esriProgressSpiral
 
             'Set step progressor
-            Dim pStepProgressor As ESRI.ArcGIS.esriSystem.IStepProgressor
             pStepProgressor = pProgressDialog
             pStepProgressor.MinRange = 0
             pStepProgressor.MaxRange = 10
@@ -1084,15 +1089,11 @@ Public Class Frm_TrajectoryAnalysis
             '******************************
             'Summary output inital values
 
-            Dim sTAOUT_UD As String    'Ellipse trajectories output w/out "_UD"
-            Dim sDateNum As String    'Date of processing
-            Dim sTimeStr As String    'Time of processing
-
-            ' InStr is 1-based and String.Remove is 0-based, hence the -1. The first "_UD" found
-            ' is the one taken out, e.g. "G_Ell_EL20000IF1o4_GL180_UD" becomes
+            ' InStrRev is 1-based and String.Remove is 0-based, hence the -1. The last "_UD", the
+            ' suffix, is the one taken out, e.g. "G_Ell_EL20000IF1o4_GL180_UD" becomes
             ' "G_Ell_EL20000IF1o4_GL180". This name must match the one FormErrorHandler checked
             ' without the suffix.
-            sTAOUT_UD = TAF.sTAOUT.Remove(InStr(TAF.sTAOUT, "_UD") - 1, 3)    'Accurate output name w/out "_UD"
+            sTAOUT_UD = TAF.sTAOUT.Remove(InStrRev(TAF.sTAOUT, "_UD") - 1, 3)    'Accurate output name w/out "_UD"
             sDateNum = Now.Month.ToString & "/" & Now.Day.ToString & "/" & Now.Year.ToString
             ' The date and time fields are not zero-padded, and seconds carry the millisecond
             ' fraction, e.g. "9:5:7.25".
@@ -1310,10 +1311,14 @@ Public Class Frm_TrajectoryAnalysis
         Catch ex As Exception
             'Error tracker code
 
+            sSUMMARY = sSUMMARY & SumEndProgram("ERROR: Trajectory analysis error.", sDateNum, sTimeStr)
+            Call ProgressDialogDispose(pProgressDialog, pStepProgressor, pTrackCancel, pProgressDialogFact)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Trajectory Analysis Error")
             Clipboard.Clear()
-            ' On any exception the summary built so far is put on the clipboard. No summary file
-            ' is written on this path.
+            ' On any exception the error is shown and ends the summary, which is put on the
+            ' clipboard and offered for saving.
             Clipboard.SetText(sSUMMARY)
+            Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
 
         End Try
 

@@ -1730,8 +1730,11 @@ Module PublicModule
             Next
         End If
 
-        sOutputReport = sOutputReport & String.Format(sString3, ResTable(0, iRCount), ResTable(1, iRCount), ResTable(2, iRCount), _
-           Math.Round(CType(ResTable(3, iRCount), Double), 1), CType(ResTable(4, iRCount), Double)) & vbCrLf
+        ' With no features there is no data row, only the header.
+        If iRCount > 0 Then
+            sOutputReport = sOutputReport & String.Format(sString3, ResTable(0, iRCount), ResTable(1, iRCount), ResTable(2, iRCount), _
+               Math.Round(CType(ResTable(3, iRCount), Double), 1), CType(ResTable(4, iRCount), Double)) & vbCrLf
+        End If
         sOutputReport = sOutputReport & String.Format(sString5, "_") & vbCrLf
         sOutputReport = sOutputReport & vbCrLf
 

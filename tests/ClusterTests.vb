@@ -100,9 +100,25 @@ Public Class ClusterTests
 
     <Fact>
     Public Sub AThresholdNoClusterReachesStopsTheRunWithItsMessage()
-        Dim answerer = Run(Sub(f) f.txtDDPNUM.Text = "30")
+        Dim answerer = Run(Sub(f)
+                               f.txtDDPNUM.Text = "30"
+                               f.txtBDOUT.Text = "B_MP1"
+                           End Sub)
         Assert.Contains("There are no crater clusters with >=30 craters.", answerer.Texts)
         Assert.DoesNotContain(m_host.Map.LayerList, Function(l) l.Name.StartsWith("E_"))
+        ' Only the "_MP" suffix is taken off the buffer name to name the dissolved clusters.
+        Assert.True(CType(Layer("Craters").Workspace, Workspace).Contains("B_MP1"))
+    End Sub
+
+    <Fact>
+    Public Sub AFailingStepAfterTheBufferStageIsShownClosesTheProgressDialogAndEndsTheSavedSummary()
+        ' A join left from an earlier run with the same names makes the spatial join fail.
+        CType(Layer("Craters").Workspace, Workspace).CreateFeatureClass("Craters_B_Craters_N1500DFF1o5_JOIN", ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint, Nothing, {})
+        Dim report = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        Dim answerer = Run(Sub(f) Exit Sub, report)
+        Assert.Contains("Cluster Analysis Error", answerer.Captions)
+        Assert.Empty(Application.OpenForms.OfType(Of ESRI.ArcGIS.Framework.ProgressDialog)())
+        Assert.Contains("ERROR: Cluster analysis error.", IO.File.ReadAllText(report))
     End Sub
 
     <Fact>
@@ -110,6 +126,7 @@ Public Class ClusterTests
         Dim answerer As New ModalAnswerer()
         Using answerer
             Using TestHost.WhenShown(Of Frm_ClusterAnalysis)(Sub(f)
+                                                                 f.btnOK.PerformClick()
                                                                  TestHost.DropDown(f.cboLAYER)
                                                                  f.cboLAYER.SelectedItem = "Craters"
                                                                  f.txtNQUERY.Text = "0"
@@ -125,7 +142,7 @@ Public Class ClusterTests
                 m_host.Press("CyviTo.Cmd_ClusterAnalysis")
             End Using
         End Using
-        Assert.Equal({"Please enter a valid 'Nearest neighbor distance' number to continue.",
+        Assert.Equal({"Please select feature layer.", "Please enter a valid 'Nearest neighbor distance' number to continue.",
                       "Please enter a valid 'Points per cluster' number to continue.",
                       "Buffer output name already exists."}, answerer.Texts)
         Assert.Equal(3, m_host.Map.LayerList.Count)

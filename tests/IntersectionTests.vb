@@ -106,17 +106,35 @@ Public Class IntersectionTests
 
     <Fact>
     Public Sub ThresholdsThatLeaveNoClusterStopWithTheMessageAndStillSaveTheSummary()
-        Dim report = Run("Trajectories", Sub(f) TypeInto(f.txtCPNUM, "11"))
+        Dim report = Run("Trajectories", Sub(f)
+                                             TypeInto(f.txtCPNUM, "11")
+                                             TypeInto(f.txtIOUT, "I_MP1")
+                                         End Sub)
 
         Assert.Equal("There are no intersection clusters with >=11 intersections.", m_answerer.Texts(0))
         Assert.Equal("Centroid Analysis Interrupted", m_answerer.Captions(0))
         Assert.Contains("INTERRUPTED: No clusters to compute centroid.", report)
-        Assert.False(CType(Cls("Trajectories").Workspace, Workspace).Contains("M_B_I_Trajectories_N30000DFF1o7_P11"))
+        Dim ws = CType(Cls("Trajectories").Workspace, Workspace)
+        Assert.False(ws.Contains("M_B_I_MP1_N30000DFF1o7_P11"))
+        ' Only the "_MP" suffix is taken off to name the collected intersections and the dissolved clusters.
+        Assert.True(ws.Contains("I_MP1") AndAlso ws.Contains("B_I_MP1_N30000DFF1o7"))
     End Sub
 
-    ''' <summary>The summary's tables on two and on seven centroids that tie on count: the statistics give the
+    <Fact>
+    Public Sub AFailingStepAfterTheBufferStageIsShownClosesTheProgressDialogAndEndsTheSavedSummary()
+        ' A join left from an earlier run with the same names makes the spatial join fail.
+        CType(Cls("Trajectories").Workspace, Workspace).CreateFeatureClass("I_Trajectories_B_I_Trajectories_N30000DFF1o7_JOIN", esriGeometryType.esriGeometryPoint, Nothing, {})
+        Dim report = Run("Trajectories", Sub(f) Exit Sub)
+
+        Assert.Equal("Intersection Analysis Error", m_answerer.Captions(0))
+        Assert.Empty(Application.OpenForms.OfType(Of ESRI.ArcGIS.Framework.ProgressDialog)())
+        Assert.Contains("ERROR: Intersection analysis error.", report)
+    End Sub
+
+    ''' <summary>The summary's tables on no, two and seven centroids that tie on count: the statistics give the
     ''' median, and the top results are the first five by count descending, then area ascending.</summary>
     <Theory>
+    <InlineData(0)>
     <InlineData(2)>
     <InlineData(7)>
     Public Sub TheSummaryGivesTheMedianAndAtMostFiveTopCentroidsByCountThenArea(ByVal rows As Integer)
@@ -135,6 +153,8 @@ Public Class IntersectionTests
         Dim expected = Enumerable.Range(0, rows).OrderByDescending(Function(i) counts(i)).ThenBy(Function(i) areas(i)).Take(5)
         Assert.Contains("|OBJECTID|B_JOID|B_PNT_COUNT|B_AREA_KM2|B_PNT_DENS|", table)
         Assert.Equal(expected.Select(Function(i) {CStr(i + 1), CStr(11 + i), CStr(counts(i)), areas(i).ToString("F1"), (counts(i) / areas(i)).ToString("F4")}), TableRows(table))
+        ' No centroids give the header alone, and no statistics.
+        If rows = 0 Then Exit Sub
         Dim sorted = areas.Take(rows).OrderBy(Function(a) a).ToArray()
         Assert.Contains(String.Format("| 50% Median         ={0,16:F4}|", (sorted((rows - 1) \ 2) + sorted(rows \ 2)) / 2), CalcStats("Areas", fc.Name, "B_AREA_KM2"))
     End Sub

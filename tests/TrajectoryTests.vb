@@ -124,7 +124,9 @@ Public Class TrajectoryTests
         RunClusterAnalysis()
         Dim names As New List(Of String)
         Dim answerer = Press(Sub(f)
+                                 Pick(f, Ell)
                                  names.Add(Pick(f, "Study_Area"))
+                                 f.btnOK.PerformClick()
                                  names.Add(Pick(f, Ell))
                                  f.chkCEEJV.Checked = True
                                  f.radTDDIST.PerformClick()
@@ -138,16 +140,39 @@ Public Class TrajectoryTests
                                  f.radTDDEG.PerformClick()
                                  f.cboTDDEGVAL.SelectedItem = "360"
                                  names.Add(f.txtTAOUT.Text)
+                                 f.txtTAOUT.Text = "G_UD_360"
                                  f.btnOK.PerformClick()
-                             End Sub, DialogResult.No)
+                             End Sub, DialogResult.Yes)
 
         Const name = "G_" & Ell & "_EL20000IF1o4_GL"
         Assert.Equal({"", name & "180", name & "C500000_V4000", name & "360"}, names)
-        Assert.Equal({"Missing Field(s)", "Invalid Parameter", "Invalid Parameter", "Trajectory Analysis Interrupted", "Summary File"}, answerer.Captions)
-        Assert.StartsWith("Please enter a valid 'Inverse flattening'", answerer.Texts(1))
-        Assert.Equal("Trajectory analysis output name already exists.", answerer.Texts(2))
-        Assert.Equal("There are no ellipses with major-axis >= 20000 and inverse flattening <= 1.4", answerer.Texts(3))
-        Assert.Null(m_host.Map.LayerOf(name & "360_UD"))
+        Assert.Equal({"Missing Field(s)", "Missing Parameter", "Invalid Parameter", "Invalid Parameter", "Trajectory Analysis Interrupted", "Summary File"}, answerer.Captions)
+        Assert.StartsWith("Please enter a valid 'Inverse flattening'", answerer.Texts(2))
+        Assert.Equal("Trajectory analysis output name already exists.", answerer.Texts(3))
+        Assert.Equal("There are no ellipses with major-axis >= 20000 and inverse flattening <= 1.4", answerer.Texts(4))
+        ' Only the "_UD" suffix is taken off the typed name.
+        Assert.Equal("G_UD_360_SUM", answerer.ProposedFileName)
+        Assert.Null(m_host.Map.LayerOf("G_UD_360_UD"))
+    End Sub
+
+    <Fact>
+    Public Sub AFailingStepIsShownClosesTheProgressDialogAndEndsTheSavedSummary()
+        RunClusterAnalysis()
+        ' An ellipse whose rotation was emptied cannot be read.
+        Dim ellipses = Cls(Ell), first = ellipses.AllFeatures().First()
+        first.Value(ellipses.FindField("Rotation")) = DBNull.Value
+        first.Store()
+        Dim report = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        Dim answerer = Press(Sub(f)
+                                 f.txtEMAVAL.Text = "1000"
+                                 f.txtEIFVAL.Text = "10"
+                                 Pick(f, Ell)
+                                 f.btnOK.PerformClick()
+                             End Sub, DialogResult.Yes, report)
+
+        Assert.Equal("Trajectory Analysis Error", answerer.Captions(0))
+        Assert.Empty(Application.OpenForms.OfType(Of ESRI.ArcGIS.Framework.ProgressDialog)())
+        Assert.Contains("ERROR: Trajectory analysis error.", IO.File.ReadAllText(report))
     End Sub
 
     <Fact>
