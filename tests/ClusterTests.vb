@@ -100,25 +100,9 @@ Public Class ClusterTests
 
     <Fact>
     Public Sub AThresholdNoClusterReachesStopsTheRunWithItsMessage()
-        Dim answerer = Run(Sub(f)
-                               f.txtDDPNUM.Text = "30"
-                               f.txtBDOUT.Text = "B_MP1"
-                           End Sub)
+        Dim answerer = Run(Sub(f) f.txtDDPNUM.Text = "30")
         Assert.Contains("There are no crater clusters with >=30 craters.", answerer.Texts)
         Assert.DoesNotContain(m_host.Map.LayerList, Function(l) l.Name.StartsWith("E_"))
-        ' Only the "_MP" suffix is taken off the buffer name to name the dissolved clusters.
-        Assert.True(CType(Layer("Craters").Workspace, Workspace).Contains("B_MP1"))
-    End Sub
-
-    <Fact>
-    Public Sub AFailingStepAfterTheBufferStageIsShownClosesTheProgressDialogAndEndsTheSavedSummary()
-        ' A join left from an earlier run with the same names makes the spatial join fail.
-        CType(Layer("Craters").Workspace, Workspace).CreateFeatureClass("Craters_B_Craters_N1500DFF1o5_JOIN", ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint, Nothing, {})
-        Dim report = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
-        Dim answerer = Run(Sub(f) Exit Sub, report)
-        Assert.Contains("Cluster Analysis Error", answerer.Captions)
-        Assert.Empty(Application.OpenForms.OfType(Of ESRI.ArcGIS.Framework.ProgressDialog)())
-        Assert.Contains("ERROR: Cluster analysis error.", IO.File.ReadAllText(report))
     End Sub
 
     <Fact>

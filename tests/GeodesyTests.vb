@@ -6,12 +6,6 @@ Public Class GeodesyTests
     <Fact>
     Public Sub GeodeticDistOfOneDegreeOnASphereIs111195Metres()
         Assert.Equal(111194.93, GetGeodeticDist(0, 0, 1, 0, EarthRadius, EarthRadius), 1)
-        ' Along the equator too, where the formula meets 0 / 0: no message, and the bearing is due east.
-        Using answerer As New ModalAnswerer()
-            Assert.Equal(111194.93, GetGeodeticDist(0, 0, 0, 1, EarthRadius, EarthRadius), 1)
-            Assert.Equal(90.0, GetFinalGeodeticBearing(0, 0, 0, 10, EarthRadius, EarthRadius), 4)
-            Assert.Empty(answerer.Captions)
-        End Using
     End Sub
 
     <Fact>

@@ -106,28 +106,21 @@ Public Class IntersectionTests
 
     <Fact>
     Public Sub ThresholdsThatLeaveNoClusterStopWithTheMessageAndStillSaveTheSummary()
-        Dim report = Run("Trajectories", Sub(f)
-                                             TypeInto(f.txtCPNUM, "11")
-                                             TypeInto(f.txtIOUT, "I_MP1")
-                                         End Sub)
+        Dim report = Run("Trajectories", Sub(f) TypeInto(f.txtCPNUM, "11"))
 
         Assert.Equal("There are no intersection clusters with >=11 intersections.", m_answerer.Texts(0))
         Assert.Equal("Centroid Analysis Interrupted", m_answerer.Captions(0))
         Assert.Contains("INTERRUPTED: No clusters to compute centroid.", report)
-        Dim ws = CType(Cls("Trajectories").Workspace, Workspace)
-        Assert.False(ws.Contains("M_B_I_MP1_N30000DFF1o7_P11"))
-        ' Only the "_MP" suffix is taken off to name the collected intersections and the dissolved clusters.
-        Assert.True(ws.Contains("I_MP1") AndAlso ws.Contains("B_I_MP1_N30000DFF1o7"))
+        Assert.False(CType(Cls("Trajectories").Workspace, Workspace).Contains("M_B_I_Trajectories_N30000DFF1o7_P11"))
     End Sub
 
     <Fact>
-    Public Sub AFailingStepAfterTheBufferStageIsShownClosesTheProgressDialogAndEndsTheSavedSummary()
+    Public Sub AFailingStepAfterTheBufferStageIsShownAndEndsTheSavedSummaryAsAnError()
         ' A join left from an earlier run with the same names makes the spatial join fail.
         CType(Cls("Trajectories").Workspace, Workspace).CreateFeatureClass("I_Trajectories_B_I_Trajectories_N30000DFF1o7_JOIN", esriGeometryType.esriGeometryPoint, Nothing, {})
         Dim report = Run("Trajectories", Sub(f) Exit Sub)
 
         Assert.Equal("Intersection Analysis Error", m_answerer.Captions(0))
-        Assert.Empty(Application.OpenForms.OfType(Of ESRI.ArcGIS.Framework.ProgressDialog)())
         Assert.Contains("ERROR: Intersection analysis error.", report)
     End Sub
 

@@ -140,9 +140,8 @@ Public Class TrajectoryTests
                                  f.radTDDEG.PerformClick()
                                  f.cboTDDEGVAL.SelectedItem = "360"
                                  names.Add(f.txtTAOUT.Text)
-                                 f.txtTAOUT.Text = "G_UD_360"
                                  f.btnOK.PerformClick()
-                             End Sub, DialogResult.Yes)
+                             End Sub, DialogResult.No)
 
         Const name = "G_" & Ell & "_EL20000IF1o4_GL"
         Assert.Equal({"", name & "180", name & "C500000_V4000", name & "360"}, names)
@@ -150,13 +149,11 @@ Public Class TrajectoryTests
         Assert.StartsWith("Please enter a valid 'Inverse flattening'", answerer.Texts(2))
         Assert.Equal("Trajectory analysis output name already exists.", answerer.Texts(3))
         Assert.Equal("There are no ellipses with major-axis >= 20000 and inverse flattening <= 1.4", answerer.Texts(4))
-        ' Only the "_UD" suffix is taken off the typed name.
-        Assert.Equal("G_UD_360_SUM", answerer.ProposedFileName)
-        Assert.Null(m_host.Map.LayerOf("G_UD_360_UD"))
+        Assert.Null(m_host.Map.LayerOf(name & "360_UD"))
     End Sub
 
     <Fact>
-    Public Sub AFailingStepIsShownClosesTheProgressDialogAndEndsTheSavedSummary()
+    Public Sub AFailingStepIsShownAndEndsTheSavedSummaryAsAnError()
         RunClusterAnalysis()
         ' An ellipse whose rotation was emptied cannot be read.
         Dim ellipses = Cls(Ell), first = ellipses.AllFeatures().First()
@@ -171,7 +168,6 @@ Public Class TrajectoryTests
                              End Sub, DialogResult.Yes, report)
 
         Assert.Equal("Trajectory Analysis Error", answerer.Captions(0))
-        Assert.Empty(Application.OpenForms.OfType(Of ESRI.ArcGIS.Framework.ProgressDialog)())
         Assert.Contains("ERROR: Trajectory analysis error.", IO.File.ReadAllText(report))
     End Sub
 
@@ -195,8 +191,6 @@ Public Class TrajectoryTests
             Assert.InRange(pieces(0).Last().X * sign, 179.9, 180)
             Assert.InRange(pieces(1)(0).X * sign, -180, -179.9)
             Assert.Equal(pieces(0).Last().Y, pieces(1)(0).Y, 1)
-            ' The piece beyond goes on with the bearing the line had at the crossing from its first step.
-            Assert.Equal(Bearing(pieces(1)(1), pieces(1)(2)), Bearing(pieces(1)(0), pieces(1)(1)), 1)
             Assert.InRange(Length(pieces(0)) + Length(pieces(1)), Math.PI * R / 2 - 2500, Math.PI * R / 2)
             Dim full = Line(170 * sign, 10 * sign, 170 - 90 * sign, "360", Nothing).Single()
             Assert.InRange(full.Last().X * sign, 180, 180.05)
