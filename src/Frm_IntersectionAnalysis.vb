@@ -215,7 +215,7 @@ Public Class Frm_IntersectionAnalysis
     ''' txtIOUT is not rebuilt here, so a hand-edited intersect name carries into the buffer and
     ''' centroid names.
     ''' </summary>
-    Private Sub LMINB_NumTBoxNRadsUpd(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNQUERY.Leave, txtBDDISTFVAL.Leave, txtBDDISTFVAL.Leave, txtBDDISTVAL.Leave, txtIOUT.Leave, radBDDISTF.Click, radBDDIST.Click, radBDFIELD.Click
+    Private Sub LMINB_NumTBoxNRadsUpd(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNQUERY.Leave, txtBDDISTFVAL.Leave, txtBDDISTVAL.Leave, txtIOUT.Leave, radBDDISTF.Click, radBDDIST.Click, radBDFIELD.Click
         'Check for proper input:
         Try
             ' Integers are normalised through CInt, so "30000.4" becomes "30000". A negative
@@ -730,7 +730,7 @@ Public Class Frm_IntersectionAnalysis
             AddField(sBuffName, "PNT_COUNT", esriFieldType.esriFieldTypeInteger, 0, 0, 0)
             pProDlg.Description = "Obtaining cluster intersection count..."
             sSummary += vbNewLine & " [Obtaining cluster intersection count...]"
-            PointCount(sBuffName, sIntName, CType(1, esriSpatialRelationEnum), "PNT_COUNT")
+            PointCount(sBuffName, sIntName, esriSpatialRelEnum.esriSpatialRelIntersects, "PNT_COUNT")
             Try
                 sSummary += CalcStats("Number of Intersections per Cluster", sBuffName, "PNT_COUNT")
             Catch ex As Exception
