@@ -112,7 +112,6 @@ Public Class DWin_ExportSel 'the form - dockable window
 
         Dim pDoc As IDocument
         Dim pMxDoc As IMxDocument
-        Dim pMap As IMap
         Dim pUID As UID
         Dim pEnumLayers As IEnumLayer
         Dim pLayer As ILayer
@@ -143,7 +142,7 @@ Public Class DWin_ExportSel 'the form - dockable window
 
         Catch excError As Exception
             ' This message also appears when the list is only partly filled.
-            MsgBox("No valid layers available", CType(MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, MsgBoxStyle), "No Feature Layers")
+            MsgBox("No valid layers available", MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "No Feature Layers")
         End Try
 
     End Sub
@@ -165,7 +164,6 @@ Public Class DWin_ExportSel 'the form - dockable window
 
         Dim pDoc As IDocument
         Dim pMxDoc As IMxDocument
-        Dim pMap As IMap
         Dim pUID As UID
         Dim pEnumLayers As IEnumLayer
         Dim pLayer As ILayer
@@ -188,7 +186,7 @@ Public Class DWin_ExportSel 'the form - dockable window
 
         'test workspace - File geodatabase type
         If Not pFeaLayer.DataSourceType = "File Geodatabase Feature Class" Then
-            MsgBox("Make sure the layer selected is a 'Feature Class' within a 'File Geodatabase'", CType(MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, MsgBoxStyle), "Invalid Geodatabase Type")
+            MsgBox("Make sure the layer selected is a 'Feature Class' within a 'File Geodatabase'", MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "Invalid Geodatabase Type")
             ' Setting -1 raises SelectedIndexChanged again, and that pass clears txtOUT and
             ' m_sExFLayer.
             Me.cmbLAYER.SelectedIndex = -1
@@ -278,22 +276,16 @@ Public Class DWin_ExportSel 'the form - dockable window
         Dim vMSG As Object
 
         Dim sInWS As String
-        Dim sOutWS As String
         Dim sOutFC As String
-        Dim vResults As Object
 
         Dim pInFds As IDataset
         Dim pInFC As IFeatureClass
-        Dim pInDsName As IDataset
         Dim pInWorkspace As IWorkspace
 
-        Dim pOutFCursor As IFeatureCursor
         Dim pOutFClass As IFeatureClass
         Dim pOutDs As IDataset
-        Dim pOutDsNames As IEnumDatasetName
         Dim pOutWorkspace As IWorkspace
         Dim pOutGeoDS As IGeoDataset
-        Dim pOutDsName As IDatasetName
 
         'export based on selection objects
         Dim pFeaSelect As IFeatureSelection
@@ -302,7 +294,6 @@ Public Class DWin_ExportSel 'the form - dockable window
         Dim pExportOp As IExportOperation
         Dim pOutFCname As IFeatureClassName
 
-        Dim pFeaLayer As IFeatureLayer
         Dim pInDsNames As IDatasetName
         Dim pInFCname As IFeatureClassName
         Dim pOutDsNames2 As IEnumDataset
@@ -324,7 +315,7 @@ Public Class DWin_ExportSel 'the form - dockable window
         ' Both conditions are evaluated, so GetFLayerByName has already run even when nothing is
         ' selected.
         If Me.cmbLAYER.SelectedIndex = -1 Or pExFLayer Is Nothing Then
-            MsgBox("Please select feature layer.", CType(MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, MsgBoxStyle), "Missing Parameter")
+            MsgBox("Please select feature layer.", MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "Missing Parameter")
             Exit Sub
         End If
 
@@ -350,7 +341,7 @@ Public Class DWin_ExportSel 'the form - dockable window
         pSelSet = pFeaSelect.SelectionSet
         ' Stops before any workspace is opened or any dialog is shown.
         If pSelSet.Count <= 0 Then
-            MsgBox("There are no selected features to export.", CType(MsgBoxStyle.OKOnly + MsgBoxStyle.Information, MsgBoxStyle), "No Features")
+            MsgBox("There are no selected features to export.", MsgBoxStyle.OKOnly + MsgBoxStyle.Information, "No Features")
             Exit Sub
         End If
 
@@ -379,7 +370,7 @@ Public Class DWin_ExportSel 'the form - dockable window
             sOutFC = pOutDs.Name
             ' Case is ignored, so "Wells_E1" and "WELLS_E1" count as the same name.
             If UCase(sOutFC) = UCase(Me.txtOUT.Text) Then
-                MsgBox("Output name already exists.", CType(MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, MsgBoxStyle), "Invalid Parameter")
+                MsgBox("Output name already exists.", MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "Invalid Parameter")
                 Exit Sub
             End If
             pOutDs = pOutDsNames2.Next
