@@ -71,9 +71,9 @@ Public Class Frm_ClusterAnalysis
             cboLAYER.Items.Clear()
             Dim pUID As New UID
             pUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
-            Dim pe As IEnumLayer = (pMxDoc.FocusMap.Layers(pUID, True))
+            Dim pEnumLayer As IEnumLayer = pMxDoc.FocusMap.Layers(pUID, True)
             Dim pLayer As ILayer
-            pLayer = pe.Next
+            pLayer = pEnumLayer.Next
             Do Until pLayer Is Nothing
                 ' An exception anywhere in the walk ends the listing and shows the no-layers
                 ' message. Names already added stay in the list. A layer with a broken data source
@@ -82,7 +82,7 @@ Public Class Frm_ClusterAnalysis
                 If Not pFLayer.FeatureClass Is Nothing AndAlso pFLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then
                     cboLAYER.Items.Add(pLayer.Name)
                 End If
-                pLayer = pe.Next
+                pLayer = pEnumLayer.Next
             Loop
         Catch ex As Exception
             MsgBox("No point feature layers available.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "No Layers")
@@ -117,7 +117,6 @@ Public Class Frm_ClusterAnalysis
         If cboLAYER.SelectedIndex <> -1 Then
 
             'Get selected layer
-            Dim pUID As New UID
             ' Only file geodatabase feature classes are accepted, compared exactly against the
             ' data source type text. The later name checks open the workspace with
             ' FileGDBWorkspaceFactory.
@@ -1089,7 +1088,6 @@ Public Class Frm_ClusterAnalysis
                                 Dim sMAJORAXISRULE As String = "Dim Output As Double" & vbNewLine & "If [XStdDist] > [YStdDist] Then" & vbNewLine & "Output = [XStdDist] * 2" & vbNewLine & "Else" & vbNewLine & "Output = [YStdDist] * 2" & vbNewLine & "End If"
                                 Dim sMINORAXISRULE As String = "Dim Output As Double" & vbNewLine & "If [XStdDist] < [YStdDist] Then" & vbNewLine & "Output = [XStdDist] * 2" & vbNewLine & "Else" & vbNewLine & "Output = [YStdDist] * 2" & vbNewLine & "End If"
                                 Dim sINVFLATRULE As String = "Dim Output As Double" & vbNewLine & "If [XStdDist] > [YStdDist] Then" & vbNewLine & "Output = [XStdDist] / ([XStdDist] - [YStdDist])" & vbNewLine & "Else" & vbNewLine & "Output = [YStdDist] / ([YStdDist] - [XStdDist])" & vbNewLine & "End If"
-                                Dim sCLUSTERJOIN As String = "Dim Output As Integer" & vbNewLine & "Output=[" & sDISSOLVE & ".PNT_COUNT]"
                                 ' Each rule text defines Output, and "Output" is the expression
                                 ' that stores it in the field.
                                 AddField(CAF.sDDOUT, "MAJ_AXIS", esriFieldType.esriFieldTypeDouble, 0, 0, 0)

@@ -99,10 +99,8 @@ Public Class Frm_IntersectionAnalysis
 
     Private Sub cboLAYER_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboLAYER.SelectedIndexChanged
         If cboLAYER.SelectedIndex <> -1 Then
-            Dim pUid As UID
             Dim pFLayer As IFeatureLayer
 
-            pUid = New UID
             pFLayer = GetFLayerByName(cboLAYER.Text)
 
             ' Only File Geodatabase feature classes are accepted, because FormErrorHandler reopens

@@ -68,7 +68,7 @@ Public Class Frm_TrajectoryAnalysis
         pDoc = m_pApp.Document
 
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument    'ArcMap Map Document
-        pMxDoc = CType(pDoc, ESRI.ArcGIS.ArcMapUI.IMxDocument)
+        pMxDoc = pDoc
 
         '******************************
         'Load polygon layers into combo box
@@ -152,8 +152,6 @@ Public Class Frm_TrajectoryAnalysis
             Dim pFC As ESRI.ArcGIS.Geodatabase.IFeatureClass
             Dim pFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
             pFLayer = GetFLayerByName(cboLAYER.Text)
-
-            Dim pUID As UID = New UID
 
             '******************************
             'Check selected feature layer type and geodatabase type
