@@ -807,9 +807,6 @@ Module PublicModule
         Dim gp As Geoprocessor
         Dim pTrkCan As ITrackCancel
 
-        Dim strAppendFName As IFeatureLayer   'input feature layer
-        Dim strTargetFName As IFeatureLayer   'target feature layer
-
         'Set the feature layer's name
         pFLayer1 = GetFLayerByName(appFLayer)
         pFLayer2 = GetFLayerByName(targetFLayer)
@@ -817,15 +814,12 @@ Module PublicModule
         'Set GP properties
         pTrkCan = New TrackCancel
 
-        strAppendFName = pFLayer1
-        strTargetFName = pFLayer2
-
         'Append feature layer to input feature layer
         gp = New Geoprocessor
         pAppendObject = New Append
         With pAppendObject
-            .inputs = strAppendFName
-            .target = strTargetFName
+            .inputs = pFLayer1
+            .target = pFLayer2
         End With
 
         'Execute GP
@@ -846,21 +840,17 @@ Module PublicModule
         Dim gp As Geoprocessor
         Dim pTrkCan As ITrackCancel
 
-        Dim strInFName As IFeatureLayer   'input feature layer
-
         'Set the input feature layer's name
         pFLayer = GetFLayerByName(inFLayer)
 
         'Set GP properties
         pTrkCan = New TrackCancel
 
-        strInFName = pFLayer
-
         'delete feature layer
         gp = New Geoprocessor
         pDelFObject = New DeleteFeatures
         With pDelFObject
-            .in_features = strInFName
+            .in_features = pFLayer
         End With
 
         'Execute GP
@@ -1062,13 +1052,9 @@ Module PublicModule
         Dim pRefWorkspace As IWorkspace
         Dim pLayerGeoDataset As IGeoDataset
         Dim pSpatialRef As ISpatialReference
-        Dim pOutWorkspace As IWorkspace
-        Dim pOutSpatialRef As ISpatialReference
         Dim pCreateFC As CreateFeatureclass
         Dim gp As Geoprocessor
         Dim pTrkCan As ITrackCancel
-        Dim strOutName As String
-        Dim strGeomType As String
         Dim strWorkspacePath As String
 
         'Get reference layer
@@ -1086,18 +1072,13 @@ Module PublicModule
         pLayerGeoDataset = pRefFLayer
         pSpatialRef = pLayerGeoDataset.SpatialReference
 
-        pOutWorkspace = pRefWorkspace
-        strOutName = outFName
-        strGeomType = GeomType
-        pOutSpatialRef = pSpatialRef
-
         'Create feature class
         gp = New Geoprocessor
         pCreateFC = New CreateFeatureclass
-        pCreateFC.out_path = pOutWorkspace
-        pCreateFC.out_name = strOutName
-        pCreateFC.geometry_type = strGeomType
-        pCreateFC.spatial_reference = pOutSpatialRef
+        pCreateFC.out_path = pRefWorkspace
+        pCreateFC.out_name = outFName
+        pCreateFC.geometry_type = GeomType
+        pCreateFC.spatial_reference = pSpatialRef
 
         'Execute GP
         gp.Execute(pCreateFC, pTrkCan)
@@ -1120,7 +1101,6 @@ Module PublicModule
         Dim pMPart2SPart As MultipartToSinglepart
         Dim gp As Geoprocessor
         Dim pTrkCan As ITrackCancel
-        Dim strInFLName As IFeatureLayer
         Dim strOutFLName As String
         Dim strWorkspacePath As String
 
@@ -1136,14 +1116,13 @@ Module PublicModule
         pRefWorkspace = pRefDataset.Workspace
         strWorkspacePath = pRefWorkspace.PathName
 
-        strInFLName = pRefFLayer
         ' The output is written to the input layer's workspace.
         strOutFLName = strWorkspacePath & "\" & outFLayerName
 
         'Explode multipart features
         gp = New Geoprocessor
         pMPart2SPart = New MultipartToSinglepart
-        pMPart2SPart.in_features = strInFLName
+        pMPart2SPart.in_features = pRefFLayer
         pMPart2SPart.out_feature_class = strOutFLName
 
         'Execute GP
@@ -1171,12 +1150,8 @@ Module PublicModule
         Dim pDissolve As Dissolve
         Dim gp As Geoprocessor
         Dim pTrkCan As ITrackCancel
-        Dim strInFLName As IFeatureLayer
         Dim strOutFLName As String
-        Dim strDissFields As String
         Dim strWorkspacePath As String
-        Dim bDissFields As Boolean
-        Dim bMultipart As Boolean
 
         'Get reference layer
         pRefFLayer = GetFLayerByName(inFLayer)
@@ -1190,26 +1165,19 @@ Module PublicModule
         pRefWorkspace = pRefDataset.Workspace
         strWorkspacePath = pRefWorkspace.PathName
 
-        strInFLName = pRefFLayer
         strOutFLName = strWorkspacePath & "\" & outFLayerName
-        bDissFields = dissFields
-        strDissFields = ""
-        If bDissFields Then
-            strDissFields = Fields
-        End If
-        bMultipart = allowMultipart
 
         'Dissolve layer
         gp = New Geoprocessor
         pDissolve = New Dissolve
-        pDissolve.in_features = strInFLName
+        pDissolve.in_features = pRefFLayer
         pDissolve.out_feature_class = strOutFLName
         ' Without dissFields no dissolve field is set, and Dissolve merges all features into one.
-        If bDissFields Then
-            pDissolve.dissolve_field = strDissFields
+        If dissFields Then
+            pDissolve.dissolve_field = Fields
         End If
         ' CStr gives the text "True" or "False".
-        pDissolve.multi_part = CStr(bMultipart)
+        pDissolve.multi_part = CStr(allowMultipart)
 
         'Execute GP
         gp.Execute(pDissolve, pTrkCan)
@@ -1278,7 +1246,6 @@ Module PublicModule
         Dim pTrkCan As ITrackCancel
         Dim strInFeatures As String
         Dim strOutFeatures As String
-        Dim strOutType As String
         Dim strWorkspacePath As String
 
         'Get reference layer properties
@@ -1295,8 +1262,6 @@ Module PublicModule
         ' in_features is the layer's name, not a path or the layer object.
         strInFeatures = pRefFLayer.Name
         strOutFeatures = strWorkspacePath + "\" + outFLayer
-        strOutType = outType
-
 
         'Perform intersect
         gp = New Geoprocessor
@@ -1304,7 +1269,7 @@ Module PublicModule
         With pIntersectObject
             .in_features = strInFeatures
             .out_feature_class = strOutFeatures
-            .output_type = strOutType
+            .output_type = outType
         End With
 
         'Execute GP
@@ -2101,9 +2066,7 @@ Module PublicModule
         Dim pMeanCenter As MeanCenter
         Dim gp As Geoprocessor
         Dim pTrkCan As ITrackCancel
-        Dim strInFLName As IFeatureLayer
         Dim strOutFLName As String
-        Dim strCases As String
         Dim strWorkspacePath As String
 
         'Get reference layer properties
@@ -2117,18 +2080,16 @@ Module PublicModule
         pRefWorkspace = pRefDataset.Workspace
         strWorkspacePath = pRefWorkspace.PathName
 
-        strInFLName = pRefFLayer
         strOutFLName = strWorkspacePath & "\" & outFLayer
-        strCases = CaseField
 
         'Get the mean center for the input points
         gp = New Geoprocessor
         pMeanCenter = New MeanCenter
         With pMeanCenter
-            .Input_Feature_Class = strInFLName
+            .Input_Feature_Class = pRefFLayer
             .Output_Feature_Class = strOutFLName
             ' With a case field, one mean centre is written per distinct value.
-            .Case_Field = strCases
+            .Case_Field = CaseField
         End With
 
         'Execute GP
@@ -2158,10 +2119,7 @@ Module PublicModule
         Dim gp As Geoprocessor
         Dim pDirDis As DirectionalDistribution
         Dim pTrkCan As ITrackCancel
-        Dim strInFLName As IFeatureLayer    'input feature layer
         Dim strOutFLName As String          'output feature layer name
-        Dim strEllSize As String
-        Dim strCases As String
         Dim strWorkspacePath As String
 
         'Get reference layer properties
@@ -2175,10 +2133,7 @@ Module PublicModule
         pRefWorkspace = pRefDataset.Workspace
         strWorkspacePath = pRefWorkspace.PathName
 
-        strInFLName = pRefFLayer
         strOutFLName = strWorkspacePath & "\" & outFLayerName
-        strEllSize = EllipseSize
-        strCases = CaseField
 
         'Create directional distribution ellipses
         gp = New Geoprocessor
@@ -2186,10 +2141,10 @@ Module PublicModule
         With pDirDis
             ' The output ellipses carry CenterX, CenterY and Rotation fields, which RunGeodesics
             ' reads.
-            .Input_Feature_Class = strInFLName
+            .Input_Feature_Class = pRefFLayer
             .Output_Ellipse_Feature_Class = strOutFLName
-            .Ellipse_Size = strEllSize
-            .Case_Field = strCases
+            .Ellipse_Size = EllipseSize
+            .Case_Field = CaseField
         End With
 
         'Execute GP
@@ -2217,10 +2172,7 @@ Module PublicModule
         Dim gp As Geoprocessor
         Dim pJoin As SpatialJoin
         Dim pTrkCan As ITrackCancel
-        Dim str1 As IFeatureLayer
-        Dim str2 As IFeatureLayer
         Dim strOut As String
-        Dim strJoin As String
         Dim strWorkspacePath As String
 
         'Get reference layer properties
@@ -2235,19 +2187,16 @@ Module PublicModule
         pRefWorkspace = pRefDataset.Workspace
         strWorkspacePath = pRefWorkspace.PathName
 
-        str1 = pRefFLayer1
-        str2 = pRefFLayer2
         strOut = strWorkspacePath & "\" & outFLayerName
-        strJoin = JoinOperation
 
         'Perform spatial join
         gp = New Geoprocessor
         pJoin = New SpatialJoin
         With pJoin
-            .target_features = str1
-            .join_features = str2
+            .target_features = pRefFLayer1
+            .join_features = pRefFLayer2
             .out_feature_class = strOut
-            .join_operation = strJoin
+            .join_operation = JoinOperation
         End With
 
         'Execute GP
