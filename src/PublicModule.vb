@@ -1433,7 +1433,7 @@ Module PublicModule
         Dim sSS1 As String
         Dim sSS2 As String
         Dim sSS4 As String
-        Dim sSeconds As String
+        Dim sStarLine As String
         Dim sSD As String
         Dim dSeconds As Double
         Dim dMin As Single
@@ -1449,7 +1449,7 @@ Module PublicModule
                Space(1) & "{3}" & "{4,10:F5}" & Space(1) & "{5}" & _
                "{6,9:F6}" & Space(1) & "{7}"
         sSS4 = Space(1) & StrDup(81, "=")
-        sSeconds = Space(1) & StrDup(81, "*")
+        sStarLine = Space(1) & StrDup(81, "*")
 
         'Send output to report file
         sSD = ""
@@ -1463,14 +1463,14 @@ Module PublicModule
         dDay = dSeconds / 86400
         dHr = dSeconds / 3600
         dMin = dSeconds / 60
-        sSD = sSD & vbCrLf & String.Format(sSeconds, "*")
+        sSD = sSD & vbCrLf & String.Format(sStarLine, "*")
         ' Each unit shows what remains after the whole larger units. Example: 3,725.5 s gives 0 d
         ' 1 hr 2 min 5.5 sec, and the next line gives 3725.500 sec = 62.0917 min = 1.03486 hr =
         ' 0.043119 d.
         sSD = sSD & vbCrLf & String.Format(sSS1, " Program run time:", Int(dDay), "d", _
-                           Math.Truncate(((dSeconds - (Math.Truncate(CType(dDay, Double)) * 86400)) / 3600)), "hr", _
-                           Math.Truncate((dSeconds - (Math.Truncate(CType(dHr, Double)) * 3600)) / 60), "min", _
-                           dSeconds - (Math.Truncate(CType(dMin, Double)) * 60), "sec")
+                           Math.Truncate(((dSeconds - (Math.Truncate(dDay) * 86400)) / 3600)), "hr", _
+                           Math.Truncate((dSeconds - (Math.Truncate(dHr) * 3600)) / 60), "min", _
+                           dSeconds - (Math.Truncate(dMin) * 60), "sec")
         sSD = sSD & vbCrLf & String.Format(sSS2, dSeconds, "sec =", dMin, "min =", _
                           dHr, "hr =", dDay, "d")
 
@@ -1907,16 +1907,16 @@ Module PublicModule
 
         'Measures the time it took to run the program
 
-        'Get month value
+        'Get day value
         Dim iMPosS As Integer = sSDate.IndexOf("/")
         ' This takes the text between the first and second "/". In the M/D/YYYY strings built by
         ' SumEndProgram, that is the day of the month, counted as 86,400 s per unit. Month and
         ' year are not read.
-        Dim dSMonth As Double = sSDate.Substring(iMPosS + 1, sSDate.IndexOf("/", iMPosS + 1) - (iMPosS + 1))
+        Dim dSDay As Double = sSDate.Substring(iMPosS + 1, sSDate.IndexOf("/", iMPosS + 1) - (iMPosS + 1))
 
         'Get Hour & min  & sec
         iMPosS = sSTime.IndexOf(":")
-        Dim dSHour As Double = sSTime.Substring(0, iMPosS - 0)
+        Dim dSHour As Double = sSTime.Substring(0, iMPosS)
         Dim iMPosSa As Integer = sSTime.IndexOf(":", iMPosS + 1)
         Dim dSMin As Double = sSTime.Substring(iMPosS + 1, sSTime.IndexOf(":", iMPosS + 1) - (iMPosS + 1))
         ' Everything after the second ":" is the seconds value, fraction included, as
@@ -1925,23 +1925,23 @@ Module PublicModule
         Dim dSSec As Double = sSTime.Substring(iMPosSa + 1, sSTime.Length - 1 - iMPosSa)
 
         'Calculate Seconds
-        Dim dStartSeconds As Double = (dSMonth * 86400) + (dSHour * 3600) + (dSMin * 60) + dSSec
+        Dim dStartSeconds As Double = (dSDay * 86400) + (dSHour * 3600) + (dSMin * 60) + dSSec
 
-        'Get month value
+        'Get day value
         Dim iMPosC As Integer = sCDate.IndexOf("/")
         ' The completion stamp is parsed the same way. Example: start 9:59:58.5 and end 10:0:1.25
         ' on the same day give 36001.25 - 35998.5 = 2.75 s.
-        Dim dCMonth As Double = sCDate.Substring(iMPosC + 1, sCDate.IndexOf("/", iMPosC + 1) - (iMPosC + 1))
+        Dim dCDay As Double = sCDate.Substring(iMPosC + 1, sCDate.IndexOf("/", iMPosC + 1) - (iMPosC + 1))
 
         'Get Hour & min
         iMPosC = sCTime.IndexOf(":")
-        Dim dCHour As Double = sCTime.Substring(0, iMPosC - 0)
+        Dim dCHour As Double = sCTime.Substring(0, iMPosC)
         Dim iMPosCa As Integer = sCTime.IndexOf(":", iMPosC + 1)
         Dim dCMin As Double = sCTime.Substring(iMPosC + 1, sCTime.IndexOf(":", iMPosC + 1) - (iMPosC + 1))
         Dim dCSec As Double = sCTime.Substring(iMPosCa + 1, sCTime.Length - 1 - iMPosCa)
 
         'Calculate Seconds
-        Dim dCompleteSeconds As Double = (dCMonth * 86400) + (dCHour * 3600) + (dCMin * 60) + dCSec
+        Dim dCompleteSeconds As Double = (dCDay * 86400) + (dCHour * 3600) + (dCMin * 60) + dCSec
 
         'Calculate time difference in seconds
         Seconds = dCompleteSeconds - dStartSeconds
