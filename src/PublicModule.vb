@@ -2575,24 +2575,20 @@ Module PublicModule
         Dim pNewPoint As IPoint
         Dim i As Integer
         Dim x As Integer
-        Dim dRotationEJ As Double
-        Dim dDistance As Double
         Dim dMaxDistance As Double
         Dim iStep As Integer
         Dim OldLatitude As Double
         Dim OldLongtitude As Double
-        Dim CurrentBrng As Double
         Dim CurrentDist As Double
         Dim Brng As Double
         Dim NewLatLon As Lat2BLon2B
         Dim OldLongtitude180 As Double
         Dim iLon180Iter As Integer
-        Dim dLongtitudeNew As Double
+        Dim dDistTravelled As Double
         Dim dLonCoriolis As Double
-        Dim dTimeEJ() As Double
+        Dim dDistEJ() As Double
         Dim dLat1 As Double
         Dim dLon1 As Double
-        Dim dRotEJ As Double
         Dim dDistGeodeticLine As Double
         Dim dDistLine As Double
 
@@ -2617,14 +2613,12 @@ Module PublicModule
         ' From here on X is longitude and Y is latitude, in decimal degrees.
         dLat1 = pProjLmiCenter.Y
         dLon1 = pProjLmiCenter.X
-        'Assume rotation value from selected feature
-        dRotationEJ = Rotation
         ' Lines are built in steps of dMaxDistance metres. Pass n puts a vertex at n × 1,000 m
         ' from the current segment start, so a 1,500 km limit takes about 1,500 passes per line.
         dMaxDistance = 1000
-        ReDim dTimeEJ(1)
-        dTimeEJ(0) = 0
-        dLongtitudeNew = 0
+        ReDim dDistEJ(1)
+        dDistEJ(0) = 0
+        dDistTravelled = 0
         iLon180Iter = 0
 
         'Add start point
@@ -2636,16 +2630,15 @@ Module PublicModule
 
         'Initialize the travel distances of the points
         If bCEEJV = True Then
-            ReDim dTimeEJ(1)
-            dTimeEJ(0) = 0
+            ReDim dDistEJ(1)
+            dDistEJ(0) = 0
             x = 1
         End If
 
         NewLatLon.Lat2B = 0
         NewLatLon.Lon2B = 0
-        dRotEJ = dRotationEJ
-        CurrentBrng = dRotEJ
-        Brng = CurrentBrng
+        'Assume rotation value from selected feature
+        Brng = Rotation
         OldLongtitude = dLon1
         OldLatitude = dLat1
         pEndPoint = New ESRI.ArcGIS.Geometry.Point
@@ -2711,8 +2704,8 @@ Module PublicModule
                         pNewPoint = New ESRI.ArcGIS.Geometry.Point
                         ' Drift is applied only once the line is finished. Each vertex keeps its
                         ' latitude, and its longitude is shifted by CoriolisNewLon using that
-                        ' vertex's own distance from dTimeEJ. Vertex 0 is copied unshifted.
-                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dTimeEJ(i))
+                        ' vertex's own distance from dDistEJ. Vertex 0 is copied unshifted.
+                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dDistEJ(i))
                         pNewPoint.PutCoords(dLonCoriolis, pLmiCenterPntColl.Point(i).Y)
                         pPointCollPrev.AddPoint(pNewPoint)
                     Next
@@ -2725,7 +2718,7 @@ Module PublicModule
 
                 CreateStorePLine(pPolyline2, pFromPoint, pEndPoint, pGCS, pTraFClass, EllipseID, _
                                  dLon1, dLat1)
-                dLongtitudeNew = 0
+                dDistTravelled = 0
                 Exit Do
             ElseIf CurrentDist >= dDistGeodeticLine Then
                 'create and store the polyline once the full travel distance is reached
@@ -2734,23 +2727,23 @@ Module PublicModule
                     pPointColl = pPolyline2
                     pPolyline = New Polyline
                     pPointCollPrev = pPolyline
-                    ' dLongtitudeNew is 0 on a line that starts at the crater centre. On a
+                    ' dDistTravelled is 0 on a line that starts at the crater centre. On a
                     ' continuation after a crossing or a restart it holds the length of the earlier
-                    ' segments. In that case vertex 0 has a non-zero distance in dTimeEJ(0) and is
+                    ' segments. In that case vertex 0 has a non-zero distance in dDistEJ(0) and is
                     ' shifted too.
-                    If dLongtitudeNew = 0 Then
+                    If dDistTravelled = 0 Then
                         pPointCollPrev.AddPoint(pLmiCenterPntColl.Point(0))
                         'calculate the new longtitude valu for each point
                         For i = 1 To pLmiCenterPntColl.PointCount - 1
                             pNewPoint = New ESRI.ArcGIS.Geometry.Point
-                            dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dTimeEJ(i))
+                            dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dDistEJ(i))
                             pNewPoint.PutCoords(dLonCoriolis, pLmiCenterPntColl.Point(i).Y)
                             pPointCollPrev.AddPoint(pNewPoint)
                         Next
-                    ElseIf dLongtitudeNew > 0 Then
+                    ElseIf dDistTravelled > 0 Then
                         For i = 0 To pLmiCenterPntColl.PointCount - 1
                             pNewPoint = New ESRI.ArcGIS.Geometry.Point
-                            dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dTimeEJ(i))
+                            dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dDistEJ(i))
                             pNewPoint.PutCoords(dLonCoriolis, pLmiCenterPntColl.Point(i).Y)
                             pPointCollPrev.AddPoint(pNewPoint)
                         Next
@@ -2762,9 +2755,9 @@ Module PublicModule
 
                 CreateStorePLine(pPolyline2, pFromPoint, pEndPoint, pGCS, pTraFClass, EllipseID, _
                                  dLon1, dLat1)
-                dLongtitudeNew = 0
+                dDistTravelled = 0
                 Exit Do
-            ElseIf iLon180Iter = 0 And CurrentDist + dLongtitudeNew > dDistGeodeticLine Then
+            ElseIf iLon180Iter = 0 And CurrentDist + dDistTravelled > dDistGeodeticLine Then
                 'ends the line when the total travel distance is exceeded
                 If bCEEJV = True Then
                     pPolyline2 = New Polyline
@@ -2774,7 +2767,7 @@ Module PublicModule
 
                     For i = 0 To pLmiCenterPntColl.PointCount - 1
                         pNewPoint = New ESRI.ArcGIS.Geometry.Point
-                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dTimeEJ(i))
+                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dDistEJ(i))
                         pNewPoint.PutCoords(dLonCoriolis, pLmiCenterPntColl.Point(i).Y)
                         pPointCollPrev.AddPoint(pNewPoint)
                     Next
@@ -2789,20 +2782,20 @@ Module PublicModule
                 CreateStorePLine(pPolyline2, pFromPoint, pEndPoint, pGCS, pTraFClass, EllipseID, _
                                  dLon1, dLat1)
 
-                dLongtitudeNew = 0
+                dDistTravelled = 0
                 Exit Do
             End If
 
             ' After 8,000 km (8,000 passes) on one segment, the segment restarts at the last
             ' computed point with the final geodesic bearing there, and the step counter resets.
-            ' The length of the segment just closed is added to dLongtitudeNew.
+            ' The length of the segment just closed is added to dDistTravelled.
             If CurrentDist >= 8000000 Then
                 'recalculates the geodetic bearing every 8000 km
                 Brng = GetFinalGeodeticBearing(OldLatitude, OldLongtitude, NewLatLon.Lat2B, NewLatLon.Lon2B, _
                     pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
                 OldLatitude = NewLatLon.Lat2B
                 OldLongtitude = NewLatLon.Lon2B
-                dLongtitudeNew = dLongtitudeNew + CurrentDist
+                dDistTravelled = dDistTravelled + CurrentDist
                 iStep = 1
                 CurrentDist = dMaxDistance * iStep
                 iLon180Iter = 0
@@ -2837,7 +2830,7 @@ Module PublicModule
                     'calculate the new longtitude valu for each point
                     For i = 1 To pLmiCenterPntColl.PointCount - 1
                         pNewPoint = New ESRI.ArcGIS.Geometry.Point
-                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dTimeEJ(i))
+                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dDistEJ(i))
                         pNewPoint.PutCoords(dLonCoriolis, pLmiCenterPntColl.Point(i).Y)
                         pPointCollPrev.AddPoint(pNewPoint)
                     Next
@@ -2851,7 +2844,7 @@ Module PublicModule
 
                 'reset iteration step and setup variables to continue the line after it has passed through the 180 Long
                 iStep = 1
-                dLongtitudeNew = dLongtitudeNew + CurrentDist
+                dDistTravelled = dDistTravelled + CurrentDist
                 CurrentDist = dMaxDistance * iStep
                 ' The continuation bearing is the final bearing, at the crossing point, of the
                 ' geodesic from the segment start.
@@ -2873,11 +2866,11 @@ Module PublicModule
 
                 'adds the first value to a new pline
                 If bCEEJV = True Then
-                    ' dTimeEJ restarts with the new line. Entry 0 takes dLongtitudeNew, the distance
+                    ' dDistEJ restarts with the new line. Entry 0 takes dDistTravelled, the distance
                     ' from the crater to the crossing, so drift on the new piece does not restart
                     ' from zero.
-                    ReDim dTimeEJ(1)
-                    dTimeEJ(0) = dLongtitudeNew
+                    ReDim dDistEJ(1)
+                    dDistEJ(0) = dDistTravelled
                     x = 1
                 End If
 
@@ -2900,7 +2893,7 @@ Module PublicModule
                     'calculate the new longtitude valu for each point
                     For i = 1 To pLmiCenterPntColl.PointCount - 1
                         pNewPoint = New ESRI.ArcGIS.Geometry.Point
-                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dTimeEJ(i))
+                        dLonCoriolis = CoriolisNewLon(pLmiCenterPntColl.Point(i).X, sCEEJVVAL, dDistEJ(i))
                         pNewPoint.PutCoords(dLonCoriolis, pLmiCenterPntColl.Point(i).Y)
                         pPointCollPrev.AddPoint(pNewPoint)
                     Next
@@ -2911,7 +2904,7 @@ Module PublicModule
                 CreateStorePLine(pPolyline2, pFromPoint, pEndPoint, pGCS, pTraFClass, EllipseID, _
                                  dLon1, dLat1)
                 iStep = 1
-                dLongtitudeNew = dLongtitudeNew + CurrentDist
+                dDistTravelled = dDistTravelled + CurrentDist
                 CurrentDist = dMaxDistance * iStep
                 Brng = GetFinalGeodeticBearing(OldLatitude, OldLongtitude, NewLatLon.Lat2B, NewLatLon.Lon2B, _
                                                     pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
@@ -2927,8 +2920,8 @@ Module PublicModule
                 pFromPoint.PutCoords(OldLongtitude180, NewLatLon.Lat2B)
                 pLmiCenterPntColl.AddPoint(pFromPoint)
                 If bCEEJV = True Then
-                    ReDim dTimeEJ(1)
-                    dTimeEJ(0) = dLongtitudeNew
+                    ReDim dDistEJ(1)
+                    dDistEJ(0) = dDistTravelled
                     x = 1
                 End If
                 NewLatLon = GetNewLatLon(NewLatLon.Lat2B, OldLongtitude180, Brng, CurrentDist, pGCS.Datum.Spheroid.SemiMajorAxis, pGCS.Datum.Spheroid.SemiMinorAxis)
@@ -2943,13 +2936,12 @@ Module PublicModule
             pLmiCenterPntColl.AddPoint(pEndPoint)
 
             If bCEEJV = True Then
-                ' dTimeEJ(x) holds the vertex's distance from the crater in metres: the current
-                ' segment distance plus dLongtitudeNew. CoriolisNewLon receives it as its Distance
-                ' argument. x and the vertex index advance together, so dTimeEJ(i) always belongs
+                ' dDistEJ(x) holds the vertex's distance from the crater in metres: the current
+                ' segment distance plus dDistTravelled. CoriolisNewLon receives it as its Distance
+                ' argument. x and the vertex index advance together, so dDistEJ(i) always belongs
                 ' to point i of pLmiCenterPntColl.
-                ReDim Preserve dTimeEJ(UBound(dTimeEJ) + 1)
-                dDistance = CurrentDist + dLongtitudeNew
-                dTimeEJ(x) = dDistance
+                ReDim Preserve dDistEJ(UBound(dDistEJ) + 1)
+                dDistEJ(x) = CurrentDist + dDistTravelled
             End If
             iStep = iStep + 1
 
