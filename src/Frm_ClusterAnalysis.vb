@@ -327,7 +327,7 @@ Public Class Frm_ClusterAnalysis
         Dim pFLayer As IFeatureLayer
         ' LoadProgressForm appends "_MP" to txtBDOUT, so the buffer output will be created under
         ' this name. The plain text becomes the dissolve output.
-        Dim sDISSOLVE As String = txtBDOUT.Text & "_MP"
+        Dim sBDOUT_MP As String = txtBDOUT.Text & "_MP"
 
         'Check fields for errors, finally load progress form if no errors are found
 
@@ -440,7 +440,7 @@ Public Class Frm_ClusterAnalysis
             Dim sName As String
             Do Until pDataset Is Nothing
                 sName = pDataset.Name
-                If UCase(sName) = UCase(sDISSOLVE) Then
+                If UCase(sName) = UCase(sBDOUT_MP) Then
                     MsgBox("Buffer output name already exists.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Invalid Parameter")
                     Exit Sub
                 ElseIf UCase(sName) = UCase(txtBDOUT.Text) Then
@@ -664,7 +664,7 @@ Public Class Frm_ClusterAnalysis
 
         'Variables
         Dim pSumFile As String = ""
-        Dim pCTimer As ITrackCancel
+        Dim pTrkCan As ITrackCancel
         Dim pPFDFact As IProgressDialogFactory
         Dim pPDialog As IProgressDialog2
         Dim pStepPro As IStepProgressor
@@ -675,9 +675,9 @@ Public Class Frm_ClusterAnalysis
         Try
 
             'Initialize progress dialog
-            pCTimer = New CancelTracker
+            pTrkCan = New CancelTracker
             pPFDFact = New ProgressDialogFactory
-            pPDialog = pPFDFact.Create(pCTimer, m_pApp.hWnd)
+            pPDialog = pPFDFact.Create(pTrkCan, m_pApp.hWnd)
             pPDialog.CancelEnabled = True
             pPDialog.Title = "Cluster Analysis"
             pPDialog.Animation = esriProgressAnimationTypes.esriProgressSpiral
@@ -712,12 +712,12 @@ Public Class Frm_ClusterAnalysis
                 sDISSOLVE = CAF.sBDOUT.Remove(InStrRev(CAF.sBDOUT, "_MP") - 1, 3)
 
                 'Cancel point 1: check
-                If pCTimer.Continue = False Then
+                If pTrkCan.Continue = False Then
                     ' Every cancel and interruption follows the same order: append the end line,
                     ' dispose the progress dialog, then save the report. A partial run therefore
                     ' still leaves a summary.
                     pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                    ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                    ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                     SaveSummaryReport(CAF.sDDOUT, pSumFile)
                     Exit Sub
                 End If
@@ -731,9 +731,9 @@ Public Class Frm_ClusterAnalysis
                 NearGP(CAF.sFLAYER)
 
                 'Cancel point 2: check
-                If pCTimer.Continue = False Then
+                If pTrkCan.Continue = False Then
                     pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                    ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                    ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                     SaveSummaryReport(CAF.sDDOUT, pSumFile)
                     Exit Sub
                 End If
@@ -748,7 +748,7 @@ Public Class Frm_ClusterAnalysis
                     ' The run stops here, before any output feature class is created.
                     MsgBox("Number of duplicate crater points: " & nDCount.ToString & vbNewLine & vbNewLine & "Please remove any duplicate input crater points before running the tool again.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Cluster Analysis Interrupted")
                     pSumFile = pSumFile & SumEndProgram("INTERRUPTED: Number of duplicate crater points found: " & nDCount.ToString, sDATE, sSTIME)
-                    ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                    ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                     SaveSummaryReport(CAF.sDDOUT, pSumFile)
                     Exit Sub
 
@@ -796,9 +796,9 @@ Public Class Frm_ClusterAnalysis
                     pSumFile = pSumFile & GetFeatCountSumm("Number of craters with selected distance " & CAF.sNMOD & " " & CAF.sNQUERY, CAF.sFLAYER)
 
                     'Cancel point 3: check
-                    If pCTimer.Continue = False Then
+                    If pTrkCan.Continue = False Then
                         pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                        ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                        ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                         SaveSummaryReport(CAF.sDDOUT, pSumFile)
                         Exit Sub
                     End If
@@ -820,7 +820,7 @@ Public Class Frm_ClusterAnalysis
 
                         'Cancel program
                         pSumFile = pSumFile & SumEndProgram("INTERRUPTED: Number of craters exceed 3,000.", sDATE, sSTIME)
-                        ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                        ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                         SaveSummaryReport(CAF.sDDOUT, pSumFile)
                         Exit Sub
 
@@ -861,13 +861,13 @@ Public Class Frm_ClusterAnalysis
                             ' These Continue results are discarded. Only the call in the If below
                             ' decides whether to cancel.
                             For i As Integer = 1 To 2
-                                pCTimer.Continue()
+                                pTrkCan.Continue()
                             Next
 
                             'Cancel point 4: check
-                            If pCTimer.Continue = False Then
+                            If pTrkCan.Continue = False Then
                                 pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                                ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                                ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                                 SaveSummaryReport(CAF.sDDOUT, pSumFile)
                                 Exit Sub
                             End If
@@ -881,11 +881,11 @@ Public Class Frm_ClusterAnalysis
 
                             'Cancel point 5: wait
                             For i As Integer = 1 To 4
-                                pCTimer.Continue()
+                                pTrkCan.Continue()
                             Next
-                            If pCTimer.Continue = False Then
+                            If pTrkCan.Continue = False Then
                                 pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                                ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                                ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                                 SaveSummaryReport(CAF.sDDOUT, pSumFile)
                                 Exit Sub
                             End If
@@ -899,9 +899,9 @@ Public Class Frm_ClusterAnalysis
                             pSumFile = pSumFile & vbNewLine & vbNewLine & Space(3) & ">> Number of adjacent polygons: " & nAF.ToString & vbNewLine
 
                             'Cancel point 6: check
-                            If pCTimer.Continue = False Then
+                            If pTrkCan.Continue = False Then
                                 pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                                ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                                ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                                 SaveSummaryReport(CAF.sDDOUT, pSumFile)
                                 Exit Sub
                             End If
@@ -933,16 +933,16 @@ Public Class Frm_ClusterAnalysis
 
                         Catch ex As Exception
                             pSumFile = pSumFile & SumEndProgram("ERROR: Buffer analysis error.", sDATE, sSTIME)
-                            ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                            ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                             SaveSummaryReport(CAF.sDDOUT, pSumFile)
                             Exit Sub
                         End Try
 
                         'Cancel point 7: check
-                        pCTimer.Continue()
-                        If pCTimer.Continue = False Then
+                        pTrkCan.Continue()
+                        If pTrkCan.Continue = False Then
                             pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                            ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                            ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                             SaveSummaryReport(CAF.sDDOUT, pSumFile)
                             Exit Sub
                         End If
@@ -1020,7 +1020,7 @@ Public Class Frm_ClusterAnalysis
                         If GetSelectionCount(CAF.sFLAYER & "_" & sDISSOLVE & "_JOIN") <= 0 Then
                             MsgBox("There are no crater clusters with " & CAF.sDDMOD & CAF.sDDPNUM & " craters.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Cluster Analysis Interrupted")
                             pSumFile = pSumFile & SumEndProgram("INTERRUPTED: No clusters to compute directional distributions.", sDATE, sSTIME)
-                            ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                            ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                             SaveSummaryReport(CAF.sDDOUT, pSumFile)
                             Exit Sub
 
@@ -1033,9 +1033,9 @@ Public Class Frm_ClusterAnalysis
                             ClearSelection(sDISSOLVE)
 
                             'Cancel point 8: check
-                            If pCTimer.Continue = False Then
+                            If pTrkCan.Continue = False Then
                                 pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                                ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                                ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                                 SaveSummaryReport(CAF.sDDOUT, pSumFile)
                                 Exit Sub
                             End If
@@ -1073,9 +1073,9 @@ Public Class Frm_ClusterAnalysis
                                 ClearSelection(CAF.sFLAYER & "_" & sDISSOLVE & "_JOIN")
 
                                 'Cancel point 9: check
-                                If pCTimer.Continue = False Then
+                                If pTrkCan.Continue = False Then
                                     pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                                    ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                                    ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                                     SaveSummaryReport(CAF.sDDOUT, pSumFile)
                                     Exit Sub
                                 End If
@@ -1157,9 +1157,9 @@ Public Class Frm_ClusterAnalysis
                                 Calculator(CAF.sDDOUT, "E_STDDEV", sFITRULE, False, "")
 
                                 'Cancel point 10: check
-                                If pCTimer.Continue = False Then
+                                If pTrkCan.Continue = False Then
                                     pSumFile = pSumFile & SumEndProgram("CANCELED: Cluster analysis canceled.", sDATE, sSTIME)
-                                    ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                                    ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                                     SaveSummaryReport(CAF.sDDOUT, pSumFile)
                                     Exit Sub
                                 End If
@@ -1245,7 +1245,7 @@ Public Class Frm_ClusterAnalysis
                     'If error is encountered
                 Catch ex As Exception
                     pSumFile = pSumFile & SumEndProgram("ERROR: Directional distribution analysis error.", sDATE, sSTIME)
-                    ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+                    ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
                     SaveSummaryReport(CAF.sDDOUT, pSumFile)
                     Exit Sub
                 End Try
@@ -1309,14 +1309,14 @@ Public Class Frm_ClusterAnalysis
 
             'End program
             pSumFile = pSumFile & SumEndProgram("COMPLETE: Cluster analysis complete.", sDATE, sSTIME)
-            ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+            ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
             ' The report is named after the ellipse output, as on every early exit.
             SaveSummaryReport(CAF.sDDOUT, pSumFile)
 
             'Exit on error and store summary contents in clipboard
         Catch ex As Exception
             pSumFile = pSumFile & SumEndProgram("ERROR: Cluster analysis error.", sDATE, sSTIME)
-            ProgressDialogDispose(pPDialog, pStepPro, pCTimer, pPFDFact)
+            ProgressDialogDispose(pPDialog, pStepPro, pTrkCan, pPFDFact)
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Cluster Analysis Error")
             Clipboard.Clear()
             Clipboard.SetText(pSumFile)
