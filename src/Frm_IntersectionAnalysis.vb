@@ -340,17 +340,17 @@ Public Class Frm_IntersectionAnalysis
         Dim pFLayer As IFeatureLayer
         Dim pGDataset As IGeoDataset
         Dim pDataset As IDataset
-        Dim pstrWorkspace As IWorkspace
+        Dim pWorkspace As IWorkspace
         Dim pWorkspaceFactory As IWorkspaceFactory
         Dim pWorkspaceGDB As IWorkspace
         Dim pEnumDataset As IEnumDataset
-        Dim sPFBName As String
-        Dim sIAPPUT As String
+        Dim sBDOUT_MP As String
+        Dim sIOUT_MP As String
 
         ' The intersect and buffer stages each write a "_MP" output and a plain one, so both names
         ' are checked against the existing feature classes.
-        sIAPPUT = txtIOUT.Text & "_MP"
-        sPFBName = txtBDOUT.Text & "_MP"
+        sIOUT_MP = txtIOUT.Text & "_MP"
+        sBDOUT_MP = txtBDOUT.Text & "_MP"
 
         pFLayer = GetFLayerByName(m_sIAFLayer)
         If cboLAYER.SelectedIndex = -1 Or pFLayer Is Nothing Then
@@ -406,8 +406,8 @@ Public Class Frm_IntersectionAnalysis
 
         pGDataset = pFLayer.FeatureClass
         pDataset = pGDataset
-        pstrWorkspace = pDataset.Workspace
-        Dim strPathName As String = pstrWorkspace.PathName
+        pWorkspace = pDataset.Workspace
+        Dim strPathName As String = pWorkspace.PathName
         pWorkspaceFactory = New FileGDBWorkspaceFactoryClass
         pWorkspaceGDB = pWorkspaceFactory.OpenFromFile(strPathName, 0)
         ' Only feature classes returned by this workspace's Datasets enumeration are compared,
@@ -426,13 +426,13 @@ Public Class Frm_IntersectionAnalysis
                 End If
             End If
 
-            If UCase(strFCName) = UCase(sIAPPUT) Then
+            If UCase(strFCName) = UCase(sIOUT_MP) Then
                 MsgBox("Intersect analysis output name already exists.", MsgBoxStyle.Exclamation, "Invalid Parameter")
                 Exit Sub
             ElseIf UCase(strFCName) = UCase(txtIOUT.Text) Then
                 MsgBox("Intersect analysis output name already exists.", MsgBoxStyle.Exclamation, "Invalid Parameter")
                 Exit Sub
-            ElseIf UCase(strFCName) = UCase(sPFBName) Then
+            ElseIf UCase(strFCName) = UCase(sBDOUT_MP) Then
                 MsgBox("Buffer analysis output name already exists.", MsgBoxStyle.Exclamation, "Invalid Parameter")
                 Exit Sub
             ElseIf UCase(strFCName) = UCase(txtBDOUT.Text) Then
