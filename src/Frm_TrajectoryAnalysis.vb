@@ -514,14 +514,14 @@ Public Class Frm_TrajectoryAnalysis
         pGeoDataset = pFLayer.FeatureClass
         pDataset = pGeoDataset
         pWksp = pDataset.Workspace
-        Dim sLayerName As String
-        sLayerName = pWksp.PathName
+        Dim sWkspPath As String
+        sWkspPath = pWksp.PathName
 
         'Open Geodatabases
         pWkspFact = New FileGDBWorkspaceFactory
         ' The layer's workspace path is reopened as a File Geodatabase. This relies on the
         ' DataSourceType check made when the layer was chosen.
-        pEditWksp = pWkspFact.OpenFromFile(sLayerName, 0)
+        pEditWksp = pWkspFact.OpenFromFile(sWkspPath, 0)
         pEnumDataset = pEditWksp.Datasets(ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureClass)
 
         pEnumDataset.Reset()
@@ -1033,7 +1033,7 @@ Public Class Frm_TrajectoryAnalysis
     ''' <summary>
     ''' Pipeline: select ellipses, create the temporary "_UD" polyline class, add join fields,
     ''' generate geodesics, dissolve into the final class, add parameter fields, remove the
-    ''' temporary layer. Every exit path saves the summary except the exception path.
+    ''' temporary layer. Every exit path saves the summary.
     ''' </summary>
     Private Sub MIROVIO_Trajectory_Analysis_Program( _
                 ByVal TAF As TAPARAM _
@@ -1056,7 +1056,7 @@ Public Class Frm_TrajectoryAnalysis
         Dim pProgressDialogFact As ESRI.ArcGIS.Framework.IProgressDialogFactory
         Dim pProgressDialog As ESRI.ArcGIS.Framework.IProgressDialog2
         Dim pStepProgressor As ESRI.ArcGIS.esriSystem.IStepProgressor
-        Dim sTAOUT_UD As String    'Ellipse trajectories output w/out "_UD"
+        Dim sTAOUT_FINAL As String    'Final trajectories output w/out "_UD"
         Dim sDateNum As String    'Date of processing
         Dim sTimeStr As String    'Time of processing
 
@@ -1091,7 +1091,7 @@ Public Class Frm_TrajectoryAnalysis
             ' suffix, is the one taken out, e.g. "G_Ell_EL20000IF1o4_GL180_UD" becomes
             ' "G_Ell_EL20000IF1o4_GL180". This name must match the one FormErrorHandler checked
             ' without the suffix.
-            sTAOUT_UD = TAF.sTAOUT.Remove(InStrRev(TAF.sTAOUT, "_UD") - 1, 3)    'Accurate output name w/out "_UD"
+            sTAOUT_FINAL = TAF.sTAOUT.Remove(InStrRev(TAF.sTAOUT, "_UD") - 1, 3)    'Accurate output name w/out "_UD"
             sDateNum = Now.Month.ToString & "/" & Now.Day.ToString & "/" & Now.Year.ToString
             ' The date and time fields are not zero-padded, and seconds carry the millisecond
             ' fraction, e.g. "9:5:7.25".
@@ -1135,7 +1135,7 @@ Public Class Frm_TrajectoryAnalysis
                         )
                 sSUMMARY = sSUMMARY & SumEndProgram("INTERRUPTED: No ellipses to compute trajectories.", sDateNum, sTimeStr)
                 Call ProgressDialogDispose(pProgressDialog, pStepProgressor, pTrackCancel, pProgressDialogFact)
-                Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
+                Call SaveSummaryReport(sTAOUT_FINAL, sSUMMARY)
                 Exit Sub
 
             End If
@@ -1165,7 +1165,7 @@ Public Class Frm_TrajectoryAnalysis
             If pTrackCancel.Continue = False Then
                 sSUMMARY = sSUMMARY & SumEndProgram("CANCELED: Trajectory analysis canceled.", sDateNum, sTimeStr)
                 Call ProgressDialogDispose(pProgressDialog, pStepProgressor, pTrackCancel, pProgressDialogFact)
-                Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
+                Call SaveSummaryReport(sTAOUT_FINAL, sSUMMARY)
                 Exit Sub
             End If
 
@@ -1193,7 +1193,7 @@ Public Class Frm_TrajectoryAnalysis
             If pTrackCancel.Continue = False Then
                 sSUMMARY = sSUMMARY & SumEndProgram("CANCELED: Trajectory analysis canceled.", sDateNum, sTimeStr)
                 Call ProgressDialogDispose(pProgressDialog, pStepProgressor, pTrackCancel, pProgressDialogFact)
-                Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
+                Call SaveSummaryReport(sTAOUT_FINAL, sSUMMARY)
                 Exit Sub
             End If
 
@@ -1206,7 +1206,7 @@ Public Class Frm_TrajectoryAnalysis
             ' on the temporary class before it is filled.
             Call DissolveGP( _
                     TAF.sTAOUT, _
-                    sTAOUT_UD, _
+                    sTAOUT_FINAL, _
                     True, _
                     "E_JOID;E_LON;E_LAT", _
                     True _
@@ -1215,7 +1215,7 @@ Public Class Frm_TrajectoryAnalysis
             'Put dissolve feature count summary into summary variable
             sSUMMARY = sSUMMARY & GetFeatCountSumm( _
                     "Total number of generated trajectories", _
-                    sTAOUT_UD _
+                    sTAOUT_FINAL _
                     )
 
             For i As Integer = 1 To 3
@@ -1225,7 +1225,7 @@ Public Class Frm_TrajectoryAnalysis
             If pTrackCancel.Continue = False Then
                 sSUMMARY = sSUMMARY & SumEndProgram("CANCELED: Trajectory analysis canceled.", sDateNum, sTimeStr)
                 Call ProgressDialogDispose(pProgressDialog, pStepProgressor, pTrackCancel, pProgressDialogFact)
-                Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
+                Call SaveSummaryReport(sTAOUT_FINAL, sSUMMARY)
                 Exit Sub
             End If
 
@@ -1254,25 +1254,25 @@ Public Class Frm_TrajectoryAnalysis
                 sGDISTVAL = TAF.sTDDISTVAL & "m"
             End If
 
-            Call AddField(sTAOUT_UD, "E_MAJAXIS", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
+            Call AddField(sTAOUT_FINAL, "E_MAJAXIS", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
             ' The stored text includes the operator, e.g. ">=20000", so these fields are strings
             ' rather than numbers.
-            Call Calculator(sTAOUT_UD, "E_MAJAXIS", TAF.sEMAMOD & TAF.sEMAVAL, False, "")
-            Call AddField(sTAOUT_UD, "E_INVFLAT", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
-            Call Calculator(sTAOUT_UD, "E_INVFLAT", TAF.sEIFMOD & TAF.sEIFVAL, False, "")
-            Call AddField(sTAOUT_UD, "G_DIST", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
-            Call Calculator(sTAOUT_UD, "G_DIST", sGDISTVAL, False, "")
+            Call Calculator(sTAOUT_FINAL, "E_MAJAXIS", TAF.sEMAMOD & TAF.sEMAVAL, False, "")
+            Call AddField(sTAOUT_FINAL, "E_INVFLAT", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
+            Call Calculator(sTAOUT_FINAL, "E_INVFLAT", TAF.sEIFMOD & TAF.sEIFVAL, False, "")
+            Call AddField(sTAOUT_FINAL, "G_DIST", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
+            Call Calculator(sTAOUT_FINAL, "G_DIST", sGDISTVAL, False, "")
 
             'Add coriolis effect velocity if specified by user
             If TAF.bCEEJV = True Then
-                Call AddField(sTAOUT_UD, "G_CEEJECTVEL", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
-                Call Calculator(sTAOUT_UD, "G_CEEJECTVEL", TAF.sCEEJVVAL & "m/s", False, "")
+                Call AddField(sTAOUT_FINAL, "G_CEEJECTVEL", ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, 0, 0, 0)
+                Call Calculator(sTAOUT_FINAL, "G_CEEJECTVEL", TAF.sCEEJVVAL & "m/s", False, "")
             End If
 
             If pTrackCancel.Continue = False Then
                 sSUMMARY = sSUMMARY & SumEndProgram("CANCELED: Trajectory analysis canceled.", sDateNum, sTimeStr)
                 Call ProgressDialogDispose(pProgressDialog, pStepProgressor, pTrackCancel, pProgressDialogFact)
-                Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
+                Call SaveSummaryReport(sTAOUT_FINAL, sSUMMARY)
                 Exit Sub
             End If
 
@@ -1296,7 +1296,7 @@ Public Class Frm_TrajectoryAnalysis
             sSUMMARY = sSUMMARY & vbNewLine & Space(1) & "OUTPUT FEATURE LAYERS (2)"
             sSUMMARY = sSUMMARY & vbNewLine & Space(1) & "-ON MAP:"
             sSUMMARY = sSUMMARY & vbNewLine & Space(3) & "Trajectory polylines:"
-            sSUMMARY = sSUMMARY & vbNewLine & Space(4) & sTAOUT_UD
+            sSUMMARY = sSUMMARY & vbNewLine & Space(4) & sTAOUT_FINAL
             sSUMMARY = sSUMMARY & vbNewLine & Space(1) & "-NOT ON MAP:"
             sSUMMARY = sSUMMARY & vbNewLine & Space(3) & "Trajectory polylines:"
             sSUMMARY = sSUMMARY & vbNewLine & Space(4) & TAF.sTAOUT
@@ -1304,7 +1304,7 @@ Public Class Frm_TrajectoryAnalysis
             'Update summary file, progess and notify user of completion
             sSUMMARY = sSUMMARY & SumEndProgram("COMPLETE: Trajectory analysis complete.", sDateNum, sTimeStr)
             Call ProgressDialogDispose(pProgressDialog, pStepProgressor, pTrackCancel, pProgressDialogFact)
-            Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
+            Call SaveSummaryReport(sTAOUT_FINAL, sSUMMARY)
 
         Catch ex As Exception
             'Error tracker code
@@ -1316,7 +1316,7 @@ Public Class Frm_TrajectoryAnalysis
             ' On any exception the error is shown and ends the summary, which is put on the
             ' clipboard and offered for saving.
             Clipboard.SetText(sSUMMARY)
-            Call SaveSummaryReport(sTAOUT_UD, sSUMMARY)
+            Call SaveSummaryReport(sTAOUT_FINAL, sSUMMARY)
 
         End Try
 
