@@ -34,8 +34,8 @@ Public Class Frm_IntersectionAnalysis
 
         ' The defaults are "<=" for the near distance and ">=" for points per cluster, chosen by
         ' position in the designer item lists.
-        If cboNMOD.SelectedIndex = -1 Then : cboNMOD.SelectedIndex = 3 : End If
-        If cboCMOD.SelectedIndex = -1 Then : cboCMOD.SelectedIndex = 4 : End If
+        If cboNMOD.SelectedIndex = -1 Then cboNMOD.SelectedIndex = 3
+        If cboCMOD.SelectedIndex = -1 Then cboCMOD.SelectedIndex = 4
 
         If chkLAYMERGE.Checked = False Then
             splcLAYMER.Panel1Collapsed = True
